@@ -1,0 +1,90 @@
+// Stand-in for the mail library that the samples call (see README.md): what the SMTP, POP3 and IMAP
+// classes share, handing on to MailKit's clients.
+using System;
+using System.Linq;
+using System.Security.Cryptography.X509Certificates;
+using MailKit;
+using MailKit.Security;
+using MailBee.Security;
+
+namespace MailBee
+{
+    internal class Service
+    {
+        private readonly MailService _client;
+
+        internal Service(MailService client)
+        {
+            _client = client;
+            // Any server certificate is accepted; the caller checks it through SslCertificates.
+            _client.ServerCertificateValidationCallback = (sender, certificate, chain, errors) =>
+            {
+                SslCertificates = new ClientServerCertificates(new Certificate(new X509Certificate2(certificate)));
+                return true;
+            };
+        }
+
+        internal ClientServerCertificates SslCertificates { get; private set; }
+
+        internal void Connect(string host, int port, SslStartupMode mode)
+        {
+            SecureSocketOptions options = mode == SslStartupMode.OnConnect ? SecureSocketOptions.SslOnConnect
+                : mode == SslStartupMode.UseStartTls ? SecureSocketOptions.StartTls : SecureSocketOptions.None;
+            Run(() => _client.Connect(host, port, options));
+        }
+
+        internal void Login(string accountName, string password, AuthenticationMethods methods)
+        {
+            if (methods == AuthenticationMethods.None)
+            {
+                return;
+            }
+            if ((methods & AuthenticationMethods.All) == AuthenticationMethods.Regular)
+            {
+                foreach (string mechanism in _client.AuthenticationMechanisms.ToList())
+                {
+                    if (mechanism != "PLAIN" && mechanism != "LOGIN")
+                    {
+                        _client.AuthenticationMechanisms.Remove(mechanism);
+                    }
+                }
+            }
+            Run(() => _client.Authenticate(accountName, password));
+        }
+
+        internal void Disconnect()
+        {
+            Run(() => _client.Disconnect(true));
+        }
+
+        // Runs a call of the MailKit client and turns its failures into the exceptions callers catch.
+        internal static T Run<T>(Func<T> call)
+        {
+            try
+            {
+                return call();
+            }
+            catch (MailBeeException)
+            {
+                throw;
+            }
+            catch (SslHandshakeException ex)
+            {
+                throw new MailBeeSslWin32Exception(ex.Message, ex);
+            }
+            catch (System.Security.Authentication.AuthenticationException ex)
+            {
+                throw new MailBeeSslWin32Exception(ex.Message, ex);
+            }
+            catch (Exception ex)
+            {
+                throw new MailBeeException(ex.Message, ex);
+            }
+        }
+
+        internal static void Run(Action call)
+        {
+            Run<object>(() => { call(); return null; });
+        }
+    }
+}
