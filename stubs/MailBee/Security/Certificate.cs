@@ -1,6 +1,7 @@
 // Stand-in for the mail library that the samples call (see README.md): a certificate.
 using System;
 using System.Security.Cryptography.X509Certificates;
+using Org.BouncyCastle.Crypto;
 
 namespace MailBee.Security
 {
@@ -11,7 +12,19 @@ namespace MailBee.Security
             X509 = certificate;
         }
 
+        // A certificate of a .pfx file or a .cer file, read by BouncyCastle, with its private key if any.
+        internal Certificate(Org.BouncyCastle.X509.X509Certificate certificate, AsymmetricKeyParameter key)
+            : this(new X509Certificate2(certificate.GetEncoded()))
+        {
+            Bc = certificate;
+            Key = key;
+        }
+
         internal X509Certificate2 X509 { get; private set; }
+
+        internal Org.BouncyCastle.X509.X509Certificate Bc { get; private set; }
+
+        internal AsymmetricKeyParameter Key { get; private set; }
 
         public string IssuedTo
         {
@@ -30,7 +43,7 @@ namespace MailBee.Security
 
         public bool HasPrivateKey
         {
-            get { return X509.HasPrivateKey; }
+            get { return Key != null || X509.HasPrivateKey; }
         }
     }
 
