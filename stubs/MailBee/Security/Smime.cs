@@ -15,11 +15,6 @@ using BcCertificate = Org.BouncyCastle.X509.X509Certificate;
 
 namespace MailBee.Security
 {
-    public static class Powerup
-    {
-        public static string LicenseKey;
-    }
-
     // The checks of Verify: a flag is set in the result when its check was asked for and failed.
     [Flags]
     public enum MessageVerificationFlags
