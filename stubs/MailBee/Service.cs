@@ -16,10 +16,11 @@ namespace MailBee
         internal Service(MailService client)
         {
             _client = client;
-            // Any server certificate is accepted; the caller checks it through SslCertificates.
+            // Any server certificate is accepted; the caller checks it through SslCertificates. MailKit's
+            // sender is the host name.
             _client.ServerCertificateValidationCallback = (sender, certificate, chain, errors) =>
             {
-                SslCertificates = new ClientServerCertificates(new Certificate(new X509Certificate2(certificate)));
+                SslCertificates = new ClientServerCertificates(new Certificate(new X509Certificate2(certificate), sender as string));
                 return true;
             };
         }

@@ -1,15 +1,20 @@
 // Stand-in for the mail library that the samples call (see README.md): a certificate.
 using System;
+using System.Linq;
 using System.Security.Cryptography.X509Certificates;
 
 namespace MailBee.Security
 {
     public class Certificate
     {
-        internal Certificate(X509Certificate2 certificate)
+        internal Certificate(X509Certificate2 certificate, string hostName = null)
         {
             X509 = certificate;
+            _hostName = hostName;
         }
+
+        // The host the certificate was received from; null for certificates from files and stores.
+        private readonly string _hostName;
 
         internal X509Certificate2 X509 { get; private set; }
 
@@ -31,6 +36,38 @@ namespace MailBee.Security
         public bool HasPrivateKey
         {
             get { return X509.HasPrivateKey; }
+        }
+
+        public CertificateValidationFlags Validate()
+        {
+            CertificateValidationFlags flags = CertificateValidationFlags.None;
+            using (X509Chain chain = new X509Chain())
+            {
+                chain.ChainPolicy.RevocationMode = X509RevocationMode.NoCheck;
+                if (!chain.Build(X509))
+                {
+                    foreach (X509ChainStatus status in chain.ChainStatus)
+                    {
+                        flags |= (CertificateValidationFlags)status.Status;
+                    }
+                }
+            }
+            if (_hostName != null && !NamesHost())
+            {
+                flags |= CertificateValidationFlags.NameMismatch;
+            }
+            return flags;
+        }
+
+        private bool NamesHost()
+        {
+            // The subject alternative names ("DNS Name=a, IP Address=b") or else the common name.
+            X509Extension altNames = X509.Extensions["2.5.29.17"];
+            string[] names = altNames == null ? new[] { X509.GetNameInfo(X509NameType.SimpleName, false) }
+                : altNames.Format(false).Split(',').Select(n => n.Substring(n.IndexOf('=') + 1).Trim()).ToArray();
+            int dot = _hostName.IndexOf('.');
+            return names.Any(n => string.Equals(n, _hostName, StringComparison.OrdinalIgnoreCase)
+                || n.StartsWith("*.") && dot > 0 && string.Equals(n.Substring(1), _hostName.Substring(dot), StringComparison.OrdinalIgnoreCase));
         }
     }
 

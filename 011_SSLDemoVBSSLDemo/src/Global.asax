@@ -1,0 +1,1 @@
+<%@ Application Inherits="SSLDemo_VB.Global1" %>
