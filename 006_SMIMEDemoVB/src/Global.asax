@@ -1,0 +1,1 @@
+<%@ Application Inherits="SMIMEDemo_VB.Global1" %>
