@@ -3,6 +3,7 @@
 using System;
 using System.Linq;
 using System.Security.Cryptography.X509Certificates;
+using System.Threading;
 using MailKit;
 using MailKit.Security;
 using MailBee.Security;
@@ -12,6 +13,7 @@ namespace MailBee
     internal class Service
     {
         private readonly MailService _client;
+        private readonly CancellationTokenSource _abort = new CancellationTokenSource();
 
         internal Service(MailService client)
         {
@@ -26,11 +28,22 @@ namespace MailBee
 
         internal ClientServerCertificates SslCertificates { get; private set; }
 
+        // Passed to every call of the client, so that Abort makes the pending one throw.
+        internal CancellationToken AbortToken
+        {
+            get { return _abort.Token; }
+        }
+
+        internal void Abort()
+        {
+            _abort.Cancel();
+        }
+
         internal void Connect(string host, int port, SslStartupMode mode)
         {
             SecureSocketOptions options = mode == SslStartupMode.OnConnect ? SecureSocketOptions.SslOnConnect
                 : mode == SslStartupMode.UseStartTls ? SecureSocketOptions.StartTls : SecureSocketOptions.None;
-            Run(() => _client.Connect(host, port, options));
+            Run(() => _client.Connect(host, port, options, AbortToken));
         }
 
         internal void Login(string accountName, string password, AuthenticationMethods methods)
@@ -49,12 +62,12 @@ namespace MailBee
                     }
                 }
             }
-            Run(() => _client.Authenticate(accountName, password));
+            Run(() => _client.Authenticate(accountName, password, AbortToken));
         }
 
         internal void Disconnect()
         {
-            Run(() => _client.Disconnect(true));
+            Run(() => _client.Disconnect(true, AbortToken));
         }
 
         // Runs a call of the MailKit client and turns its failures into the exceptions callers catch.

@@ -1,0 +1,1 @@
+<%@ Application Inherits="POP3Demo1.Global1" %>
