@@ -115,7 +115,8 @@ namespace MailBee.Mime
             get
             {
                 var attachments = new AttachmentCollection();
-                attachments.AddRange(_mime.Attachments.OfType<MimePart>().Select(part => new Attachment(part)));
+                // A signed message's signature is not one of its attachments.
+                attachments.AddRange(_mime.Attachments.OfType<MimePart>().Where(part => !(part is ApplicationPkcs7Signature)).Select(part => new Attachment(part)));
                 return attachments;
             }
         }
