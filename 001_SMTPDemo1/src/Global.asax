@@ -1,0 +1,1 @@
+<%@ Application Inherits="SMTPDemo1.Global1" %>
