@@ -7,15 +7,16 @@ using Xunit;
 
 namespace CsTests
 {
-    // Mono keeps HKLM in files under MONO_REGISTRY_PATH: point it at a temp dir before any registry use,
-    // so the machine's store (/etc/mono/registry) is never touched. Child processes inherit it.
+    // Mono keeps HKLM in files under MONO_REGISTRY_PATH: point it at a fresh dir beside the tests before
+    // any registry use, so the machine's store (/etc/mono/registry) is never touched. Children inherit it.
     static class Store
     {
         static Store()
         {
-            string dir = TempDir();
+            string dir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "registry");
+            if (Directory.Exists(dir))
+                Directory.Delete(dir, true);
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", dir);
-            AppDomain.CurrentDomain.ProcessExit += (s, e) => Directory.Delete(dir, true);
         }
 
         public static void Init() { }
