@@ -2,6 +2,7 @@
 using System;
 using System.Linq;
 using System.Security.Cryptography.X509Certificates;
+using Org.BouncyCastle.Crypto;
 
 namespace MailBee.Security
 {
@@ -13,10 +14,22 @@ namespace MailBee.Security
             _hostName = hostName;
         }
 
+        // A certificate of a .pfx file or a .cer file, read by BouncyCastle, with its private key if any.
+        internal Certificate(Org.BouncyCastle.X509.X509Certificate certificate, AsymmetricKeyParameter key)
+            : this(new X509Certificate2(certificate.GetEncoded()))
+        {
+            Bc = certificate;
+            Key = key;
+        }
+
         // The host the certificate was received from; null for certificates from files and stores.
         private readonly string _hostName;
 
         internal X509Certificate2 X509 { get; private set; }
+
+        internal Org.BouncyCastle.X509.X509Certificate Bc { get; private set; }
+
+        internal AsymmetricKeyParameter Key { get; private set; }
 
         public string IssuedTo
         {
@@ -35,7 +48,7 @@ namespace MailBee.Security
 
         public bool HasPrivateKey
         {
-            get { return X509.HasPrivateKey; }
+            get { return Key != null || X509.HasPrivateKey; }
         }
 
         public CertificateValidationFlags Validate()
