@@ -32,7 +32,8 @@ Public Class SslDemoTests
         Return If(checked, "on", Nothing)
     End Function
 
-    Private Sub AssertCertificateReport(shown As Boolean)
+    ' Connected by IP address, the host name check fails too.
+    Private Sub AssertCertificateReport(shown As Boolean, Optional host As String = "localhost")
         Dim report = "Server certificate issued to ""localhost"" by ""localhost"" and expires at "
         If Not shown Then
             Assert.DoesNotContain(report, app.Html)
@@ -40,7 +41,7 @@ Public Class SslDemoTests
         End If
         Dim expires = New X509Certificate2(Mailbox.State & "/ssl/cert.pem").NotAfter
         Assert.Contains(report & expires.ToString() & ".", app.Html)
-        Assert.Contains("Server certificate is invalid because: UntrustedRoot.", app.Html)
+        Assert.Contains("Server certificate is invalid because: UntrustedRoot" & If(host = "localhost", "", ", NameMismatch") & ".", app.Html)
     End Sub
 
     <Fact>
@@ -77,24 +78,24 @@ Public Class SslDemoTests
     End Sub
 
     <Theory>
-    <InlineData("WebFormPop3.aspx", "995", False, True)>
-    <InlineData("WebFormPop3.aspx", "110", True, False)>
-    <InlineData("WebFormImap.aspx", "993", False, False)>
-    <InlineData("WebFormImap.aspx", "143", True, True)>
-    Public Sub NewestMessageShown(page As String, port As String, tls As Boolean, showCert As Boolean)
+    <InlineData("WebFormPop3.aspx", "995", False, True, "localhost")>
+    <InlineData("WebFormPop3.aspx", "110", True, False, "localhost")>
+    <InlineData("WebFormImap.aspx", "993", False, False, "localhost")>
+    <InlineData("WebFormImap.aspx", "143", True, True, "127.0.0.1")>
+    Public Sub NewestMessageShown(page As String, port As String, tls As Boolean, showCert As Boolean, host As String)
         Mailbox.Clear("ssl2")
         For Each subject In {"Older one", "Newest one"}
             Mailbox.Put("ssl2", "From: ssl1@example.test" & vbCrLf & "To: ssl2@example.test" & vbCrLf & "Subject: " & subject &
                         vbCrLf & vbCrLf & "Body of " & subject & vbCrLf)
         Next
         app.Get(page)
-        app.Post(page, Fields("TextBox_LicenseKey", "any", "TextBox_ServerName", "localhost", "TextBox_PortNumber", port,
+        app.Post(page, Fields("TextBox_LicenseKey", "any", "TextBox_ServerName", host, "TextBox_PortNumber", port,
             "CheckBox_TLS", Check(tls), "CheckBox_ShowServerCert", Check(showCert),
             "TextBox_AccountName", "ssl2", "TextBox_AccountPassword", "secret"), "Button_DownloadMail")
         Assert.Contains("Subject: Newest one<br>", app.Html)
         Assert.Contains("Body of Newest one", app.Html)
         Assert.DoesNotContain("Older one", app.Html)
-        AssertCertificateReport(showCert)
+        AssertCertificateReport(showCert, host)
     End Sub
 
     <Theory>
