@@ -1,0 +1,132 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+' Jobs 3, 4 (002), 8 (005) and 12 (007) against tests/mailservers, which must be started.
+<Collection("POP3 programs")>
+Public Class Pop3Tests
+    Public Sub New()
+        MailBee.License.LiftedForTests = True
+    End Sub
+
+    Private Shared Function Raw(subject As String, body As String, Optional attachment As String = Nothing,
+                                Optional type As String = "text/plain") As String
+        Dim text = $"From: Ann <ann@example.test>{vbLf}To: pop@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
+        If attachment Is Nothing Then Return text & $"Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}"
+        Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}" &
+            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
+    End Function
+
+    Private Shared Sub Fill(user As String, ParamArray messages As String())
+        Mailbox.Clear(user)
+        For Each message In messages
+            Mailbox.Put(user, message)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Pop3Demo1Win_ShowsNewestMessage()
+        Fill("pop1", Raw("Older", "old"), Raw("Newer", "new body", "a.txt"))
+        Using app As New WinFormsDriver("FormMain, POP3Demo1Win")
+            app.SetText("textBoxPop3UserName", "pop1")
+            app.SetText("textBoxPop3Password", "secret")
+            app.Click("buttonLastMessage")
+            WinFormsDriver.WaitUntil(Function() app.Text("textBoxSubject") <> "")
+            Assert.Equal("""Ann"" <ann@example.test>", app.Text("textBoxFrom"))
+            Assert.Equal("Newer", app.Text("textBoxSubject"))
+            Assert.Equal("new body", app.Text("textBoxBody").Trim())
+            Assert.Equal("a.txt; ", app.Text("textBoxAttachments"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Pop3Demo1Win_WrongPasswordThenEmptyMailbox()
+        Fill("pop1")
+        Using app As New WinFormsDriver("FormMain, POP3Demo1Win")
+            app.SetText("textBoxPop3UserName", "pop1")
+            app.SetText("textBoxPop3Password", "wrong")
+            app.Click("buttonLastMessage")
+            Assert.Contains("Authentication failed", WinFormsDriver.AnswerMessageBox())
+            app.SetText("textBoxPop3Password", "secret")
+            app.Click("buttonLastMessage")
+            Assert.Equal("Mailbox is empty", WinFormsDriver.AnswerMessageBox())
+        End Using
+    End Sub
+
+    Private Shared Function Download(web As WebApp, password As String) As String
+        web.Get("Default.aspx")
+        Return web.Post("Default.aspx", New Dictionary(Of String, String) From {
+            {"TextBox_ServerName", "localhost"}, {"TextBox_AccountName", "pop2"}, {"TextBox_AccountPassword", password}},
+            "Button_DownloadMail")
+    End Function
+
+    <Fact>
+    Public Sub Pop3Demo1Web_ShowsNewestMessageAsHtml()
+        Fill("pop2", Raw("Older", "old"), Raw("Q&A", "See http://example.test/page", "a.txt"))
+        Using web As New WebApp("005_POP3Demo1/src")
+            Dim html = Download(web, "secret")
+            Assert.Contains("From: Ann &lt;ann@example.test&gt;<br>", html)
+            Assert.Contains("Subject: Q&amp;A<br>", html)
+            Assert.Contains("See <a href=""http://example.test/page"">http://example.test/page</a>", html)
+            Assert.Contains("a.txt [5 bytes]", html)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Pop3Demo1Web_EmptyMailboxThenWrongPassword()
+        Fill("pop2")
+        Using web As New WebApp("005_POP3Demo1/src")
+            Assert.Contains("<font color=""red"">Mailbox is empty</font>", Download(web, "secret"))
+            Assert.Contains("Authentication failed", Download(web, "wrong"))
+        End Using
+    End Sub
+
+    Private Shared Function Rows(app As WinFormsDriver, list As ListView) As String()
+        WinFormsDriver.WaitUntil(Function() app.Text("labelStatus") = "Completed successfully")
+        Return app.Get(Function() list.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(3).Text & i.StateImageIndex).ToArray())
+    End Function
+
+    ' Activates a row as a double click does and returns the viewer's subject, body and attachments, closing it.
+    Private Shared Function Open(app As WinFormsDriver, list As ListView, row As Integer) As String()
+        app.Do(Sub()
+                   list.SelectedItems.Clear()
+                   list.Items(row).Selected = True
+               End Sub)
+        list.BeginInvoke(New Action(Sub() GetType(ListView).GetMethod("OnItemActivate", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(list, {EventArgs.Empty})))
+        Dim view = WinFormsDriver.WaitForForm(Function(f) f.GetType().Name = "FormViewMsg")
+        Dim shown = {"textBoxSubject", "textBoxBody", "textBoxAttachments"}.Select(Function(n) app.Text(n, view).Trim()).ToArray()
+        view.Invoke(New Action(AddressOf view.Close))
+        Return shown
+    End Function
+
+    <Fact>
+    Public Sub Pop3Demo2_ListsAndOpensMessages()
+        Fill("pop1", Raw("One", "first"), Raw("Two", "second", "a.txt"), Raw("Three", "<p>html</p>", type:="text/html"))
+        Using app As New WinFormsDriver("FormMain, POP3Demo2")
+            Dim list = app.Control(Of ListView)("listViewMsgs")
+            app.SetText("textBoxPop3User", "pop1")
+            app.SetText("textBoxPop3Password", "secret")
+            app.Click("buttonGetMailList")
+            Assert.Equal({"One-1", "Two0", "Three-1"}, Rows(app, list))
+            Assert.Equal(1, app.Get(Function() list.StateImageList.Images.Count))
+            app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewerFirst").Checked = True)
+            app.Click("buttonGetMailList")
+            Assert.Equal({"Three-1", "Two0", "One-1"}, Rows(app, list))
+            Assert.Equal({"Two", "second", "a.txt;"}, Open(app, list, 1))
+            WinFormsDriver.WaitUntil(Function() app.Get(Function() list.Enabled))
+            Assert.Equal({"Three", "", ""}, Open(app, list, 0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Pop3Demo2_EmptyInbox()
+        Fill("pop1")
+        Using app As New WinFormsDriver("FormMain, POP3Demo2")
+            app.SetText("textBoxPop3User", "pop1")
+            app.SetText("textBoxPop3Password", "secret")
+            app.Click("buttonGetMailList")
+            Assert.Equal("Inbox contains no messages", WinFormsDriver.AnswerMessageBox())
+            WinFormsDriver.WaitUntil(Function() app.Text("labelStatus") = "Completed successfully")
+        End Using
+    End Sub
+End Class

@@ -1,0 +1,94 @@
+Imports System.Reflection
+Imports System.Threading
+Imports System.Windows.Forms
+
+' Starts a WinForms program as it starts itself (its Shared Main, else Application.Run of its startup form) on an
+' STA thread under the display in DISPLAY, and drives its forms from the test through Invoke.
+Public Class WinFormsDriver
+    Implements IDisposable
+
+    Private Shared ReadOnly Timeout As TimeSpan = TimeSpan.FromSeconds(30)
+    Private ReadOnly ui As Thread
+    Public ReadOnly Form As Form
+
+    ' startupForm: assembly-qualified name of the program's startup form, e.g. "FormMain, POP3Demo2".
+    Public Sub New(startupForm As String)
+        Dim type = System.Type.GetType(startupForm, True)
+        Dim before = Application.OpenForms.Cast(Of Form)().ToList()
+        Dim main = type.GetMethod("Main", BindingFlags.Public Or BindingFlags.Static, Nothing, System.Type.EmptyTypes, Nothing)
+        ui = New Thread(Sub()
+                            If main IsNot Nothing Then
+                                main.Invoke(Nothing, Nothing)
+                            Else
+                                Application.Run(CType(Activator.CreateInstance(type), Form))
+                            End If
+                        End Sub)
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.IsBackground = True
+        ui.Start()
+        Form = WaitForForm(Function(f) type.IsInstanceOfType(f) AndAlso f.IsHandleCreated AndAlso Not before.Contains(f))
+    End Sub
+
+    ' Runs action on the thread that owns form (the main form by default).
+    Public Sub [Do](action As Action, Optional form As Form = Nothing)
+        Dim target = If(form, Me.Form)
+        target.Invoke(action)
+    End Sub
+
+    Public Function [Get](Of T)(getter As Func(Of T), Optional form As Form = Nothing) As T
+        Dim target = If(form, Me.Form)
+        Return CType(target.Invoke(getter), T)
+    End Function
+
+    ' The control named name on form (the main form by default); touch it only inside Do or Get.
+    Public Function Control(Of T As Control)(name As String, Optional form As Form = Nothing) As T
+        Return CType(If(form, Me.Form).Controls.Find(name, True).Single(), T)
+    End Function
+
+    Public Function Text(name As String, Optional form As Form = Nothing) As String
+        Dim c = Control(Of Control)(name, form)
+        Return [Get](Function() c.Text, form)
+    End Function
+
+    ' Clicks without waiting for the handler, which may open a modal box.
+    Public Sub Click(name As String, Optional form As Form = Nothing)
+        Dim b = Control(Of Button)(name, form)
+        b.BeginInvoke(New Action(AddressOf b.PerformClick))
+    End Sub
+
+    Public Sub SetText(name As String, value As String, Optional form As Form = Nothing)
+        Dim c = Control(Of Control)(name, form)
+        [Do](Sub() c.Text = value, form)
+    End Sub
+
+    ' Waits for an open, shown form that matches.
+    Public Shared Function WaitForForm(match As Func(Of Form, Boolean)) As Form
+        Dim found As Form = Nothing
+        WaitUntil(Function()
+                      found = Application.OpenForms.Cast(Of Form)().ToList().FirstOrDefault(Function(f) f.Visible AndAlso match(f))
+                      Return found IsNot Nothing
+                  End Function)
+        Return found
+    End Function
+
+    ' Waits for a message box, closes it and returns its text.
+    Public Shared Function AnswerMessageBox() As String
+        Dim box = WaitForForm(Function(f) f.GetType().FullName = "System.Windows.Forms.MessageBox+MessageBoxForm")
+        Dim message = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
+        box.Invoke(New Action(AddressOf box.Close))
+        Return message
+    End Function
+
+    Public Shared Sub WaitUntil(condition As Func(Of Boolean))
+        Dim deadline = Date.Now + Timeout
+        Do Until condition()
+            If Date.Now > deadline Then Throw New TimeoutException("condition not met in time")
+            Thread.Sleep(100)
+        Loop
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Form.IsHandleCreated Then Form.BeginInvoke(New Action(AddressOf Form.Close))
+        ui.Join(Timeout)
+    End Sub
+End Class
