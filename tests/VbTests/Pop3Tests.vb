@@ -65,7 +65,7 @@ Public Class Pop3Tests
         Fill("pop2", Raw("Older", "old"), Raw("Q&A", "See http://example.test/page", "a.txt"))
         Using web As New WebApp("005_POP3Demo1/src")
             Dim html = Download(web, "secret")
-            Assert.Contains("From: Ann &lt;ann@example.test&gt;<br>", html)
+            Assert.Contains("From: &quot;Ann&quot; &lt;ann@example.test&gt;<br>", html)
             Assert.Contains("Subject: Q&amp;A<br>", html)
             Assert.Contains("See <a href=""http://example.test/page"">http://example.test/page</a>", html)
             Assert.Contains("a.txt [5 bytes]", html)
