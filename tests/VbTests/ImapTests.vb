@@ -1,0 +1,103 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Xunit
+
+' Jobs 5, 6 (003) and 7 (004) against tests/mailservers, which must be started.
+Public Class ImapTests
+    Public Sub New()
+        MailBee.License.LiftedForTests = True
+    End Sub
+
+    Private Shared Function Raw(subject As String, Optional attachment As String = Nothing) As String
+        Dim text = $"From: Ann <ann@example.test>{vbLf}To: imap@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
+        If attachment Is Nothing Then Return text & $"Content-Type: text/plain{vbLf}{vbLf}{subject} body{vbLf}"
+        Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: text/plain{vbLf}{vbLf}{subject} body{vbLf}" &
+            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
+    End Function
+
+    ' Empties the user's Inbox and saves the messages into it; each is \Recent for the next session that opens it.
+    Private Shared Sub Fill(user As String, ParamArray messages As String())
+        Mailbox.Clear(user)
+        For Each message In messages
+            Mailbox.Put(user, message)
+        Next
+    End Sub
+
+    ' IMAP Demo 1 (004) with user imap1 or IMAP Demo 2 (003) with user imap2.
+    Private Shared Function Start(demo As Integer, password As String) As WinFormsDriver
+        Dim app As New WinFormsDriver($"FormMain, IMAPDemo{demo}")
+        app.SetText(If(demo = 1, "textBoxImapUserName", "textBoxImapUser"), $"imap{demo}")
+        app.SetText("textBoxImapPassword", password)
+        Return app
+    End Function
+
+    <Fact>
+    Public Sub ImapDemo1_ShowsNewestMessage()
+        Fill("imap1", Raw("Older"), Raw("Newer", "a.txt"))
+        Using app = Start(1, "secret")
+            app.Click("buttonLastMessage")
+            WinFormsDriver.WaitUntil(Function() app.Text("textBoxSubject") <> "")
+            Assert.Equal("""Ann"" <ann@example.test>", app.Text("textBoxFrom"))
+            Assert.Equal("imap@example.test", app.Text("textBoxTo"))
+            Assert.Equal("Newer", app.Text("textBoxSubject"))
+            Assert.Equal("Newer body", app.Text("textBoxBody").Trim())
+            Assert.Equal("a.txt; ", app.Text("textBoxAttachments"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImapDemo1_WrongPasswordThenEmptyInbox()
+        Fill("imap1")
+        Using app = Start(1, "wrong")
+            app.Click("buttonLastMessage")
+            Assert.Contains("Authentication failed", WinFormsDriver.AnswerMessageBox())
+            app.SetText("textBoxImapPassword", "secret")
+            app.Click("buttonLastMessage")
+            Assert.Equal("Inbox is empty", WinFormsDriver.AnswerMessageBox())
+        End Using
+    End Sub
+
+    ' Clicks "Get List of Messages" and waits until the list is done; expectedBox is the message box it must show.
+    Private Shared Function List(app As WinFormsDriver, Optional expectedBox As String = Nothing) As String()
+        Dim button = app.Control(Of Button)("buttonGetMailList")
+        app.Do(AddressOf button.PerformClick)
+        If expectedBox IsNot Nothing Then Assert.Equal(expectedBox, WinFormsDriver.AnswerMessageBox())
+        WinFormsDriver.WaitUntil(Function() app.Get(Function() button.Enabled))
+        Dim rows = app.Control(Of ListView)("listViewMsgs")
+        Return app.Get(Function() rows.Items.Cast(Of ListViewItem)().Select(Function(r) r.SubItems(3).Text).ToArray())
+    End Function
+
+    <Fact>
+    Public Sub ImapDemo2_ListsAllOrNewOnly()
+        Fill("imap2", Raw("First"), Raw("Second"))
+        Using app = Start(2, "secret")
+            app.Do(Sub() app.Control(Of CheckBox)("checkBoxTrySecureAuth").Checked = True)
+            Assert.Equal({"First", "Second"}, List(app))
+            Assert.Equal("Completed successfully", app.Text("labelStatus"))
+            Mailbox.Put("imap2", Raw("Third"))
+            app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewOnly").Checked = True)
+            Assert.Equal({"Third"}, List(app))
+            Assert.Empty(List(app, "Inbox contains no new messages"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ImapDemo2_NewerFirstAndOpenMessage()
+        Fill("imap2", Raw("Older", "a.txt"), Raw("Newer"))
+        Using app = Start(2, "secret")
+            app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewerFirst").Checked = True)
+            Assert.Equal({"Newer", "Older"}, List(app))
+            Dim rows = app.Control(Of ListView)("listViewMsgs")
+            app.Do(Sub()
+                       rows.Items(1).Selected = True
+                       GetType(ListView).GetMethod("OnItemActivate", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(rows, {EventArgs.Empty})
+                   End Sub)
+            Dim view = WinFormsDriver.WaitForForm(Function(f) f.Name = "FormViewMsg")
+            Assert.Equal("Older", app.Text("textBoxSubject", view))
+            Assert.Equal("Older body", app.Text("textBoxBody", view).Trim())
+            Assert.Equal("a.txt; ", app.Text("textBoxAttachments", view))
+            app.Click("buttonClose", view)
+            WinFormsDriver.WaitUntil(Function() Not view.Visible)
+        End Using
+    End Sub
+End Class
