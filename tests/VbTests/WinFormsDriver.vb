@@ -89,6 +89,9 @@ Public Class WinFormsDriver
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Form.IsHandleCreated Then Form.BeginInvoke(New Action(AddressOf Form.Close))
-        ui.Join(Timeout)
+        ' Under Mono, Application.Run may not return when the form closes just as a message box's modal loop ends.
+        Dim deadline = Date.Now + Timeout
+        Do Until ui.Join(100) OrElse Form.IsDisposed OrElse Date.Now > deadline
+        Loop
     End Sub
 End Class
