@@ -57,8 +57,9 @@ namespace MailBee.Pop3Mail
             return true;
         }
 
-        // Connects on a worker thread, then calls the callback there with state as its AsyncState.
-        public IAsyncResult BeginConnect(string serverName, int port, bool synchronizeCallback, AsyncCallback callback, object state)
+        // Connects on a worker thread, then calls the callback there with state as its AsyncState. The flag,
+        // which callers pass as True, changes nothing here.
+        public IAsyncResult BeginConnect(string serverName, int port, bool flag, AsyncCallback callback, object state)
         {
             var connecting = new Task(s => Connect(serverName, port), state);
             _connecting = connecting;
