@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' Jobs 3, 4 (002), 8 (005) and 12 (007) against tests/mailservers, which must be started.
-<Collection("POP3 programs")>
+<Collection("WinForms")>
 Public Class Pop3Tests
     Public Sub New()
         MailBee.License.LiftedForTests = True

@@ -92,3 +92,8 @@ Public Class WinFormsDriver
         ui.Join(Timeout)
     End Sub
 End Class
+
+' Test classes that drive forms join this collection, so that no two programs' forms run at once.
+<Xunit.CollectionDefinition("WinForms", DisableParallelization:=True)>
+Public Class WinFormsCollection
+End Class
