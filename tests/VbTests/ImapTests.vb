@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports Xunit
 
 ' Jobs 5, 6 (003) and 7 (004) against tests/mailservers, which must be started.
+<Collection("WinForms")>
 Public Class ImapTests
     Public Sub New()
         MailBee.License.LiftedForTests = True
