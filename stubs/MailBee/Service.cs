@@ -101,4 +101,25 @@ namespace MailBee
             Run<object>(() => { call(); return null; });
         }
     }
+
+    // Reports the bytes of a message received so far.
+    internal class Progress : ITransferProgress
+    {
+        private readonly Action<int> _report;
+
+        internal Progress(Action<int> report)
+        {
+            _report = report;
+        }
+
+        public void Report(long bytesTransferred, long totalSize)
+        {
+            _report((int)bytesTransferred);
+        }
+
+        public void Report(long bytesTransferred)
+        {
+            _report((int)bytesTransferred);
+        }
+    }
 }

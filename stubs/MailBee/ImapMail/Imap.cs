@@ -144,7 +144,13 @@ namespace MailBee.ImapMail
         // The message by its sequence number (1 = oldest) or, with indexIsUid, by its UID.
         public MailMessage DownloadEntireMessage(long index, bool indexIsUid)
         {
-            var progress = new Progress(this);
+            var progress = new Progress(bytes =>
+            {
+                if (EnvelopeDataChunkReceived != null)
+                {
+                    EnvelopeDataChunkReceived(this, new ImapEnvelopeDataChunkReceivedEventArgs(bytes));
+                }
+            });
             MimeKit.MimeMessage mime = Service.Run(() => indexIsUid
                 ? Folder.GetMessage(new UniqueId((uint)index), CancellationToken.None, progress)
                 : Folder.GetMessage((int)index - 1, CancellationToken.None, progress));
@@ -172,29 +178,6 @@ namespace MailBee.ImapMail
                     throw new MailBeeException("No folder is selected.");
                 }
                 return _folder;
-            }
-        }
-
-        private class Progress : ITransferProgress
-        {
-            private readonly Imap _imap;
-
-            internal Progress(Imap imap)
-            {
-                _imap = imap;
-            }
-
-            public void Report(long bytesTransferred, long totalSize)
-            {
-                Report(bytesTransferred);
-            }
-
-            public void Report(long bytesTransferred)
-            {
-                if (_imap.EnvelopeDataChunkReceived != null)
-                {
-                    _imap.EnvelopeDataChunkReceived(_imap, new ImapEnvelopeDataChunkReceivedEventArgs((int)bytesTransferred));
-                }
             }
         }
     }

@@ -137,7 +137,13 @@ namespace MailBee.Pop3Mail
         // index 1 is the oldest message.
         public MailMessage DownloadEntireMessage(int index)
         {
-            var progress = new Progress(this);
+            var progress = new Progress(bytes =>
+            {
+                if (MessageDataChunkReceived != null)
+                {
+                    MessageDataChunkReceived(this, new Pop3MessageDataChunkReceivedEventArgs(bytes));
+                }
+            });
             MimeMessage mime = Service.Run(() => _client.GetMessage(index - 1, _service.AbortToken, progress));
             return new MailMessage(mime) { IndexOnServer = index };
         }
@@ -151,29 +157,6 @@ namespace MailBee.Pop3Mail
         public void Abort()
         {
             _service.Abort();
-        }
-
-        private class Progress : ITransferProgress
-        {
-            private readonly Pop3 _owner;
-
-            internal Progress(Pop3 owner)
-            {
-                _owner = owner;
-            }
-
-            public void Report(long bytesTransferred, long totalSize)
-            {
-                Report(bytesTransferred);
-            }
-
-            public void Report(long bytesTransferred)
-            {
-                if (_owner.MessageDataChunkReceived != null)
-                {
-                    _owner.MessageDataChunkReceived(_owner, new Pop3MessageDataChunkReceivedEventArgs((int)bytesTransferred));
-                }
-            }
         }
     }
 
