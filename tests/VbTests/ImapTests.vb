@@ -9,21 +9,6 @@ Public Class ImapTests
         MailBee.License.LiftedForTests = True
     End Sub
 
-    Private Shared Function Raw(subject As String, Optional attachment As String = Nothing) As String
-        Dim text = $"From: Ann <ann@example.test>{vbLf}To: imap@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
-        If attachment Is Nothing Then Return text & $"Content-Type: text/plain{vbLf}{vbLf}{subject} body{vbLf}"
-        Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: text/plain{vbLf}{vbLf}{subject} body{vbLf}" &
-            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
-    End Function
-
-    ' Empties the user's Inbox and saves the messages into it; each is \Recent for the next session that opens it.
-    Private Shared Sub Fill(user As String, ParamArray messages As String())
-        Mailbox.Clear(user)
-        For Each message In messages
-            Mailbox.Put(user, message)
-        Next
-    End Sub
-
     ' IMAP Demo 1 (004) with user imap1 or IMAP Demo 2 (003) with user imap2.
     Private Shared Function Start(demo As Integer, password As String) As WinFormsDriver
         Dim app As New WinFormsDriver($"FormMain, IMAPDemo{demo}")
@@ -34,12 +19,12 @@ Public Class ImapTests
 
     <Fact>
     Public Sub ImapDemo1_ShowsNewestMessage()
-        Fill("imap1", Raw("Older"), Raw("Newer", "a.txt"))
+        Fill("imap1", Raw("Older", "Older body"), Raw("Newer", "Newer body", "a.txt"))
         Using app = Start(1, "secret")
             app.Click("buttonLastMessage")
             WinFormsDriver.WaitUntil(Function() app.Text("textBoxSubject") <> "")
             Assert.Equal("""Ann"" <ann@example.test>", app.Text("textBoxFrom"))
-            Assert.Equal("imap@example.test", app.Text("textBoxTo"))
+            Assert.Equal("reader@example.test", app.Text("textBoxTo"))
             Assert.Equal("Newer", app.Text("textBoxSubject"))
             Assert.Equal("Newer body", app.Text("textBoxBody").Trim())
             Assert.Equal("a.txt; ", app.Text("textBoxAttachments"))
@@ -70,12 +55,12 @@ Public Class ImapTests
 
     <Fact>
     Public Sub ImapDemo2_ListsAllOrNewOnly()
-        Fill("imap2", Raw("First"), Raw("Second"))
+        Fill("imap2", Raw("First", "First body"), Raw("Second", "Second body"))
         Using app = Start(2, "secret")
             app.Do(Sub() app.Control(Of CheckBox)("checkBoxTrySecureAuth").Checked = True)
             Assert.Equal({"First", "Second"}, List(app))
             Assert.Equal("Completed successfully", app.Text("labelStatus"))
-            Mailbox.Put("imap2", Raw("Third"))
+            Mailbox.Put("imap2", Raw("Third", "Third body"))
             app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewOnly").Checked = True)
             Assert.Equal({"Third"}, List(app))
             Assert.Empty(List(app, "Inbox contains no new messages"))
@@ -84,7 +69,7 @@ Public Class ImapTests
 
     <Fact>
     Public Sub ImapDemo2_NewerFirstAndOpenMessage()
-        Fill("imap2", Raw("Older", "a.txt"), Raw("Newer"))
+        Fill("imap2", Raw("Older", "Older body", "a.txt"), Raw("Newer", "Newer body"))
         Using app = Start(2, "secret")
             app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewerFirst").Checked = True)
             Assert.Equal({"Newer", "Older"}, List(app))

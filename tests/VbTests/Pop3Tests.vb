@@ -9,21 +9,6 @@ Public Class Pop3Tests
         MailBee.License.LiftedForTests = True
     End Sub
 
-    Private Shared Function Raw(subject As String, body As String, Optional attachment As String = Nothing,
-                                Optional type As String = "text/plain") As String
-        Dim text = $"From: Ann <ann@example.test>{vbLf}To: pop@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
-        If attachment Is Nothing Then Return text & $"Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}"
-        Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}" &
-            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
-    End Function
-
-    Private Shared Sub Fill(user As String, ParamArray messages As String())
-        Mailbox.Clear(user)
-        For Each message In messages
-            Mailbox.Put(user, message)
-        Next
-    End Sub
-
     <Fact>
     Public Sub Pop3Demo1Win_ShowsNewestMessage()
         Fill("pop1", Raw("Older", "old"), Raw("Newer", "new body", "a.txt"))

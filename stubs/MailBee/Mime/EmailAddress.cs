@@ -46,21 +46,20 @@ namespace MailBee.Mime
     {
         private readonly InternetAddressList _list;
         private readonly MessageParserConfig _parser;
+        // The whole list, read and written as one address field.
+        private readonly EmailAddress _field;
 
         internal EmailAddressCollection(InternetAddressList list, MessageParserConfig parser)
         {
             _list = list;
             _parser = parser;
+            _field = new EmailAddress(list, parser);
         }
 
         public string AsString
         {
-            get { return _parser.Header(_list.ToString()); }
-            set
-            {
-                _list.Clear();
-                _list.AddRange(InternetAddressList.Parse(value ?? string.Empty));
-            }
+            get { return _field.AsString; }
+            set { _field.AsString = value; }
         }
 
         public int Count

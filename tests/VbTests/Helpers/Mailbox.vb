@@ -12,6 +12,23 @@ Public Module Mailbox
         Doveadm(raw, "save", "-u", user)
     End Sub
 
+    ' A message from Ann, with a text/plain attachment when one is named.
+    Public Function Raw(subject As String, body As String, Optional attachment As String = Nothing,
+                        Optional type As String = "text/plain") As String
+        Dim text = $"From: Ann <ann@example.test>{vbLf}To: reader@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
+        If attachment Is Nothing Then Return text & $"Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}"
+        Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}" &
+            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
+    End Function
+
+    ' Empties the user's inbox and saves the messages into it.
+    Public Sub Fill(user As String, ParamArray messages As String())
+        Clear(user)
+        For Each message In messages
+            Put(user, message)
+        Next
+    End Sub
+
     ' Raw texts of the messages in the user's inbox once there are at least count of them, oldest first.
     Public Function WaitFor(user As String, Optional count As Integer = 1) As List(Of String)
         Dim dir = Path.Combine(State, "mail", user, "Maildir")
