@@ -4,6 +4,7 @@ using System;
 using System.Linq;
 using System.Security.Cryptography.X509Certificates;
 using System.Threading;
+using System.Threading.Tasks;
 using MailKit;
 using MailKit.Security;
 using MailBee.Security;
@@ -14,6 +15,7 @@ namespace MailBee
     {
         private readonly MailService _client;
         private readonly CancellationTokenSource _abort = new CancellationTokenSource();
+        private Task _connecting;
 
         internal Service(MailService client)
         {
@@ -45,6 +47,33 @@ namespace MailBee
             SecureSocketOptions options = mode == SslStartupMode.OnConnect ? SecureSocketOptions.SslOnConnect
                 : mode == SslStartupMode.UseStartTls ? SecureSocketOptions.StartTls : SecureSocketOptions.None;
             Run(() => _client.Connect(host, port, options, AbortToken));
+        }
+
+        // Runs connect on a worker thread, which then runs the callback with state as its AsyncState.
+        internal IAsyncResult BeginConnect(Action connect, AsyncCallback callback, object state)
+        {
+            _connecting = Task.Factory.StartNew(s => connect(), state,
+                CancellationToken.None, TaskCreationOptions.LongRunning, TaskScheduler.Default);
+            if (callback != null)
+            {
+                _connecting.ContinueWith(task => callback(task), TaskContinuationOptions.LongRunning);
+            }
+            return _connecting;
+        }
+
+        // Rethrows what the connect of BeginConnect threw.
+        internal void EndConnect()
+        {
+            _connecting.GetAwaiter().GetResult();
+        }
+
+        // With SslMode UseStartTls, Connect has already secured the connection.
+        internal void StartTls()
+        {
+            if (!_client.IsSecure)
+            {
+                throw new MailBeeException("STARTTLS is started on Connect when SslMode is UseStartTls.");
+            }
         }
 
         internal void Login(string accountName, string password, AuthenticationMethods methods)

@@ -3,7 +3,6 @@
 using System;
 using System.Linq;
 using System.Threading;
-using System.Threading.Tasks;
 using MailKit;
 using MailKit.Net.Imap;
 using MailKit.Search;
@@ -17,7 +16,6 @@ namespace MailBee.ImapMail
         private readonly ImapClient _client = new ImapClient();
         private readonly Service _service;
         private IMailFolder _folder;
-        private Task _connecting;
 
         public Imap()
         {
@@ -59,30 +57,19 @@ namespace MailBee.ImapMail
             _service.Connect(serverName, port, SslMode);
         }
 
-        // Connects on a worker thread, which then runs the callback; EndConnect gives the outcome.
         public IAsyncResult BeginConnect(string serverName, int port, AsyncCallback callback, object state)
         {
-            _connecting = Task.Factory.StartNew(s => Connect(serverName, port), state,
-                CancellationToken.None, TaskCreationOptions.LongRunning, TaskScheduler.Default);
-            if (callback != null)
-            {
-                _connecting.ContinueWith(task => callback(task), TaskContinuationOptions.LongRunning);
-            }
-            return _connecting;
+            return _service.BeginConnect(() => Connect(serverName, port), callback, state);
         }
 
         public void EndConnect()
         {
-            _connecting.GetAwaiter().GetResult();
+            _service.EndConnect();
         }
 
-        // With SslMode UseStartTls, Connect has already secured the connection.
         public void StartTls()
         {
-            if (!_client.IsSecure)
-            {
-                throw new MailBeeException("STARTTLS is started on Connect when SslMode is UseStartTls.");
-            }
+            _service.StartTls();
         }
 
         public void Login(string accountName, string password)

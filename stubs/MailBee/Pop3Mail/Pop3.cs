@@ -1,8 +1,6 @@
 // Stand-in for the mail library that the samples call (see README.md): the POP3 client, handing on
 // to MailKit's Pop3Client.
 using System;
-using System.Runtime.ExceptionServices;
-using System.Threading.Tasks;
 using MailBee.Mime;
 using MailBee.Security;
 using MailKit;
@@ -15,7 +13,6 @@ namespace MailBee.Pop3Mail
     {
         private readonly Pop3Client _client = new Pop3Client();
         private readonly Service _service;
-        private Task _connecting;
 
         public Pop3()
         {
@@ -57,40 +54,21 @@ namespace MailBee.Pop3Mail
             return true;
         }
 
-        // Connects on a worker thread, then calls the callback there with state as its AsyncState. The flag,
-        // which callers pass as True, changes nothing here.
+        // The flag, which callers pass as True, changes nothing here.
         public IAsyncResult BeginConnect(string serverName, int port, bool flag, AsyncCallback callback, object state)
         {
-            var connecting = new Task(s => Connect(serverName, port), state);
-            _connecting = connecting;
-            if (callback != null)
-            {
-                connecting.ContinueWith(task => callback(task));
-            }
-            connecting.Start();
-            return connecting;
+            return _service.BeginConnect(() => Connect(serverName, port), callback, state);
         }
 
         public bool EndConnect()
         {
-            try
-            {
-                _connecting.Wait();
-            }
-            catch (AggregateException ex)
-            {
-                ExceptionDispatchInfo.Capture(ex.InnerException).Throw();
-            }
+            _service.EndConnect();
             return true;
         }
 
-        // SslMode UseStartTls has already secured the connection in Connect.
         public bool StartTls()
         {
-            if (!_client.IsSecure)
-            {
-                throw new MailBeeException("STARTTLS is started by Connect when SslMode is UseStartTls.");
-            }
+            _service.StartTls();
             return true;
         }
 
