@@ -1,5 +1,5 @@
 // Stand-in for the mail library that the samples call (see README.md): settings shared by the
-// SMTP, POP3 and IMAP classes.
+// SMTP, POP3 and IMAP classes, and the argument of the TlsStarted event.
 using System;
 
 namespace MailBee
@@ -27,5 +27,10 @@ namespace MailBee
         Manual = 0,
         OnConnect = 1,
         UseStartTls = 2
+    }
+
+    // The argument of Smtp.TlsStarted.
+    public class TlsStartedEventArgs : EventArgs
+    {
     }
 }

@@ -40,8 +40,4 @@ namespace MailBee.SmtpMail
             return server;
         }
     }
-
-    public class TlsStartedEventArgs : System.EventArgs
-    {
-    }
 }
