@@ -15,6 +15,8 @@ namespace MailBee
     {
         private readonly MailService _client;
         private readonly CancellationTokenSource _abort = new CancellationTokenSource();
+        // The context of the thread that created the client (a form's, in the WinForms samples).
+        private readonly SynchronizationContext _context = SynchronizationContext.Current;
         private Task _connecting;
 
         internal Service(MailService client)
@@ -93,6 +95,19 @@ namespace MailBee
                 }
             }
             Run(() => _client.Authenticate(accountName, password, AbortToken));
+        }
+
+        // Raises an event on the creating thread's context without waiting for it, else right here.
+        internal void Raise(Action raise)
+        {
+            if (_context == null)
+            {
+                raise();
+            }
+            else
+            {
+                _context.Post(state => raise(), null);
+            }
         }
 
         internal void Disconnect()

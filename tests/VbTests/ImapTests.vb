@@ -58,13 +58,33 @@ Public Class ImapTests
         Fill("imap2", Raw("First", "First body"), Raw("Second", "Second body"))
         Using app = Start(2, "secret")
             app.Do(Sub() app.Control(Of CheckBox)("checkBoxTrySecureAuth").Checked = True)
+            Dim seen = app.Record("labelStatus")
             Assert.Equal({"First", "Second"}, List(app))
+            SyncLock seen
+                Assert.DoesNotContain(seen, Function(s) s.OffThread)
+                Assert.Equal({"1 of 2", "2 of 2"}, seen.Select(Function(s) s.Text).Where(Function(t) t.StartsWith("Downloading message headers")).
+                    Select(Function(t) t.Split({"approx. ", " received"}, StringSplitOptions.None)(1)))
+            End SyncLock
             Assert.Equal("Completed successfully", app.Text("labelStatus"))
             Mailbox.Put("imap2", Raw("Third", "Third body"))
             app.Do(Sub() app.Control(Of CheckBox)("checkBoxNewOnly").Checked = True)
             Assert.Equal({"Third"}, List(app))
             Assert.Empty(List(app, "Inbox contains no new messages"))
         End Using
+    End Sub
+
+    ' Each envelope is reported while the fetch goes on, so an abort at the first one stops the listing.
+    <Fact>
+    Public Sub EnvelopesAreReportedAsTheyArrive()
+        Fill("imap2", Enumerable.Range(1, 40).Select(Function(i) Raw($"Message {i}", "body")).ToArray())
+        Threading.SynchronizationContext.SetSynchronizationContext(Nothing)
+        Dim imp As New MailBee.ImapMail.Imap()
+        imp.Connect("localhost")
+        imp.Login("imap2", "secret")
+        imp.SelectFolder("Inbox")
+        Dim uids = imp.Search(True, "ALL", Nothing).ToString()
+        AddHandler imp.EnvelopeDownloaded, Sub() imp.Abort()
+        Assert.Throws(Of MailBee.MailBeeException)(Function() imp.DownloadEnvelopes(uids, True, CType(31, MailBee.ImapMail.EnvelopeParts), 0))
     End Sub
 
     <Fact>

@@ -104,6 +104,29 @@ Public Class Pop3Tests
     End Sub
 
     <Fact>
+    Public Sub Pop3Demo2_OpensALargeMessageShowingRisingByteCountsFromTheFormsThread()
+        Fill("pop1", Raw("Big", "See the file.", "big.txt", attached:=String.Join(vbLf, Enumerable.Repeat(New String("x"c, 76), 52000))))
+        Using app As New WinFormsDriver("FormMain, POP3Demo2")
+            Dim list = app.Control(Of ListView)("listViewMsgs")
+            app.SetText("textBoxPop3User", "pop1")
+            app.SetText("textBoxPop3Password", "secret")
+            Dim seen = app.Record("labelStatus")
+            app.Click("buttonGetMailList")
+            Assert.Equal({"Big0"}, Rows(app, list))
+            Assert.Equal({"Big", "See the file.", "big.txt;"}, Open(app, list, 0))
+            WinFormsDriver.WaitUntil(Function() app.Text("labelStatus") = "Completed successfully")
+            SyncLock seen
+                Assert.DoesNotContain(seen, Function(s) s.OffThread)
+                Assert.Contains(("Downloading message headers list, approx. 1 of 1 received", False), seen)
+                Dim bytes = seen.Select(Function(s) Text.RegularExpressions.Regex.Match(s.Text, "approx\. (\d+) bytes")).
+                    Where(Function(m) m.Success).Select(Function(m) Integer.Parse(m.Groups(1).Value)).ToList()
+                Assert.True(bytes.Count > 1)
+                Assert.Equal(bytes.OrderBy(Function(b) b), bytes)
+            End SyncLock
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Pop3Demo2_EmptyInbox()
         Fill("pop1")
         Using app As New WinFormsDriver("FormMain, POP3Demo2")

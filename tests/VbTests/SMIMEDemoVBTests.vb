@@ -24,11 +24,11 @@ Public Class SMIMEDemoVBTests
     End Sub
 
     Private Function Send(Optional encrypt As Boolean = True, Optional pfxPassword As String = "smime1",
-                          Optional [to] As String = "smime2@example.test") As String
+                          Optional [to] As String = "smime2@example.test", Optional from As String = "smime1@example.test") As String
         Mailbox.Clear("smime2")
         app.Get("SMIMEDemo/WebFormSmtp.aspx")
         Dim fields As New Dictionary(Of String, String) From {
-            {"TextBox_ServerName", "127.0.0.1"}, {"TextBox_From", "smime1@example.test"}, {"TextBox_To", [to]},
+            {"TextBox_ServerName", "127.0.0.1"}, {"TextBox_From", from}, {"TextBox_To", [to]},
             {"TextBox_Subject", "Signed news"}, {"TextBox_Body", "Hello"}, {"CheckBox_Sign", "on"},
             {"TextBox_PrivateFilename", app.Certs & "/smime1.pfx"}, {"TextBox_PrivatePfxPassword", pfxPassword},
             {"DropDownList_PublicFileType", "file"}, {"TextBox_PublicFilename", app.Certs & "/smime2.cer"}}
@@ -74,6 +74,13 @@ Public Class SMIMEDemoVBTests
     <Fact>
     Public Sub RecipientWithoutCertificateIsNamed()
         Assert.Contains("No certificate found for smime1@example.test recipient.", Send(to:="smime2@example.test, smime1@example.test"))
+    End Sub
+
+    <Fact>
+    Public Sub MissingSenderOrRecipientAndMalformedAddressAreNamed()
+        Assert.Contains("<font color=""red"">No sender specified.</font>", Send(from:=" "))
+        Assert.Contains("<font color=""red"">No recipients specified.</font>", Send(to:=""))
+        Assert.Contains("<font color=""red"">Not an e-mail address list: smime2@</font>", Send(to:="smime2@"))
     End Sub
 
     <Fact>

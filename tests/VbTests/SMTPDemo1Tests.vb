@@ -6,11 +6,12 @@ Public Class SMTPDemo1Tests
     Private Const Log As String = Mailbox.State & "/postfix.log"
 
     Private Shared Sub Send(app As WebApp, auth As String, user As String, password As String, server As String,
-                            toUser As String, body As String, Optional asHtml As Boolean = False)
+                            toUser As String, body As String, Optional asHtml As Boolean = False,
+                            Optional toAddress As String = Nothing)
         app.Get("default.aspx")
         app.Post("default.aspx", New Dictionary(Of String, String) From {{"Auth", auth}, {"__EVENTTARGET", auth}})
         app.Post("default.aspx", New Dictionary(Of String, String) From {
-            {"TextBox_From", "Sender <smtp1@example.test>"}, {"TextBox_To", toUser & "@example.test"},
+            {"TextBox_From", "Sender <smtp1@example.test>"}, {"TextBox_To", If(toAddress, toUser & "@example.test")},
             {"TextBox_Subject", "Hi " & toUser}, {"TextBox_Body", body}, {"CheckBox_AsHtml", If(asHtml, "on", Nothing)},
             {"TextBox_ServerName", server}, {"TextBox_User", user}, {"TextBox_Password", password}}, "Button_Send")
     End Sub
@@ -51,12 +52,16 @@ Public Class SMTPDemo1Tests
     End Sub
 
     <Fact>
-    Public Sub ShowsTheServersReasonForAWrongPasswordAndTheLicenceMessageWithoutTheLift()
+    Public Sub ShowsTheServersReasonForAWrongPasswordMissingOrMalformedRecipientAndTheLicenceMessageWithoutTheLift()
         Using app As New WebApp("001_SMTPDemo1/src")
             Send(app, "RadioButton_BestAuth", "smtp1", "wrong", "127.0.0.1", "pop1", "x")
             Dim label = app.Label("Label_Output")
             Assert.Equal("Red", label.Color)
             Assert.Contains("authentication failed", label.Text)
+            Send(app, "RadioButton_NoAuth", "", "", "127.0.0.1", "pop1", "x", toAddress:="")
+            Assert.Equal(("The message has no sender or no recipients.", "Red"), app.Label("Label_Output"))
+            Send(app, "RadioButton_NoAuth", "", "", "127.0.0.1", "pop1", "x", toAddress:="<pop1@")
+            Assert.Equal(("Not an e-mail address list: <pop1@", "Red"), app.Label("Label_Output"))
         End Using
         Using app As New WebApp("001_SMTPDemo1/src", lift:=False)
             Send(app, "RadioButton_NoAuth", "", "", "127.0.0.1", "pop1", "x")

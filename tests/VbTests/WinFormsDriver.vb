@@ -17,6 +17,7 @@ Public Class WinFormsDriver
         Dim before = Application.OpenForms.Cast(Of Form)().ToList()
         Dim main = type.GetMethod("Main", BindingFlags.Public Or BindingFlags.Static, Nothing, System.Type.EmptyTypes, Nothing)
         ui = New Thread(Sub()
+                            PostToThisThread()
                             If main IsNot Nothing Then
                                 main.Invoke(Nothing, Nothing)
                             Else
@@ -29,15 +30,28 @@ Public Class WinFormsDriver
         Form = WaitForForm(Function(f) type.IsInstanceOfType(f) AndAlso f.IsHandleCreated AndAlso Not before.Contains(f))
     End Sub
 
-    ' Runs action on the thread that owns form (the main form by default).
+    ' Mono's WinForms synchronization context posts through one control, made on the first thread that used that
+    ' context; each program here runs on a thread of its own, so the control is made anew on this one.
+    Private Shared Sub PostToThisThread()
+        Dim parking As New Control()
+        parking.CreateControl()
+        GetType(WindowsFormsSynchronizationContext).GetField("invoke_control", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, parking)
+    End Sub
+
+    ' Runs action on the thread that owns form (the main form by default), under that thread's own
+    ' synchronization context, as from its message loop: the test thread's context does not flow along.
     Public Sub [Do](action As Action, Optional form As Form = Nothing)
         Dim target = If(form, Me.Form)
-        target.Invoke(action)
+        Using ExecutionContext.SuppressFlow()
+            target.Invoke(action)
+        End Using
     End Sub
 
     Public Function [Get](Of T)(getter As Func(Of T), Optional form As Form = Nothing) As T
         Dim target = If(form, Me.Form)
-        Return CType(target.Invoke(getter), T)
+        Using ExecutionContext.SuppressFlow()
+            Return CType(target.Invoke(getter), T)
+        End Using
     End Function
 
     ' The control named name on form (the main form by default); touch it only inside Do or Get.
@@ -50,10 +64,25 @@ Public Class WinFormsDriver
         Return [Get](Function() c.Text, form)
     End Function
 
+    ' The texts that the control named name takes from now on, each with whether it was set off the form's thread;
+    ' read it inside SyncLock.
+    Public Function Record(name As String) As List(Of (Text As String, OffThread As Boolean))
+        Dim c = Control(Of Control)(name)
+        Dim seen As New List(Of (Text As String, OffThread As Boolean))
+        [Do](Sub() AddHandler c.TextChanged, Sub()
+                                                 SyncLock seen
+                                                     seen.Add((c.Text, c.InvokeRequired))
+                                                 End SyncLock
+                                             End Sub)
+        Return seen
+    End Function
+
     ' Clicks without waiting for the handler, which may open a modal box.
     Public Sub Click(name As String, Optional form As Form = Nothing)
         Dim b = Control(Of Button)(name, form)
-        b.BeginInvoke(New Action(AddressOf b.PerformClick))
+        Using ExecutionContext.SuppressFlow()
+            b.BeginInvoke(New Action(AddressOf b.PerformClick))
+        End Using
     End Sub
 
     Public Sub SetText(name As String, value As String, Optional form As Form = Nothing)

@@ -115,17 +115,28 @@ namespace MailBee.ImapMail
             {
                 throw new MailBeeException("Not a UID set: " + messageIndexSet);
             }
-            var envelopes = new EnvelopeCollection();
-            envelopes.AddRange(Service.Run(() => Folder.Fetch(uids, Envelope.Items(parts)))
-                .OrderBy(summary => summary.Index).Select(summary => new Envelope(summary)));
-            foreach (Envelope envelope in envelopes)
+            IMailFolder folder = Folder;
+            EventHandler<MessageSummaryFetchedEventArgs> fetched = (sender, e) =>
             {
-                if (EnvelopeDownloaded != null)
+                ImapEnvelopeDownloadedEventHandler handler = EnvelopeDownloaded;
+                if (handler != null)
                 {
-                    EnvelopeDownloaded(this, new ImapEnvelopeDownloadedEventArgs(envelope));
+                    var envelope = new Envelope(e.Message);
+                    _service.Raise(() => handler(this, new ImapEnvelopeDownloadedEventArgs(envelope)));
                 }
+            };
+            folder.MessageSummaryFetched += fetched;
+            try
+            {
+                var envelopes = new EnvelopeCollection();
+                envelopes.AddRange(Service.Run(() => folder.Fetch(uids, Envelope.Items(parts)))
+                    .OrderBy(summary => summary.Index).Select(summary => new Envelope(summary)));
+                return envelopes;
             }
-            return envelopes;
+            finally
+            {
+                folder.MessageSummaryFetched -= fetched;
+            }
         }
 
         // The message by its sequence number (1 = oldest) or, with indexIsUid, by its UID.
@@ -133,9 +144,10 @@ namespace MailBee.ImapMail
         {
             var progress = new Progress(bytes =>
             {
-                if (EnvelopeDataChunkReceived != null)
+                ImapEnvelopeDataChunkReceivedEventHandler handler = EnvelopeDataChunkReceived;
+                if (handler != null)
                 {
-                    EnvelopeDataChunkReceived(this, new ImapEnvelopeDataChunkReceivedEventArgs(bytes));
+                    _service.Raise(() => handler(this, new ImapEnvelopeDataChunkReceivedEventArgs(bytes)));
                 }
             });
             MimeKit.MimeMessage mime = Service.Run(() => indexIsUid

@@ -23,7 +23,16 @@ namespace MailBee.Mime
             set
             {
                 _list.Clear();
-                _list.AddRange(InternetAddressList.Parse(value ?? string.Empty));
+                if (string.IsNullOrWhiteSpace(value))
+                {
+                    return;
+                }
+                InternetAddressList parsed;
+                if (!InternetAddressList.TryParse(value, out parsed))
+                {
+                    throw new MailBeeException("Not an e-mail address list: " + value);
+                }
+                _list.AddRange(parsed);
             }
         }
 

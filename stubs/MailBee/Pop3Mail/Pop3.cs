@@ -104,9 +104,10 @@ namespace MailBee.Pop3Mail
                 });
                 var message = new MailMessage(mime) { HeadersOnly = true, SizeOnServer = sizes[i], IndexOnServer = i + 1 };
                 messages.Add(message);
-                if (MessageDownloaded != null)
+                Pop3MessageDownloadedEventHandler handler = MessageDownloaded;
+                if (handler != null)
                 {
-                    MessageDownloaded(this, new Pop3MessageDownloadedEventArgs());
+                    _service.Raise(() => handler(this, new Pop3MessageDownloadedEventArgs()));
                 }
             }
             return messages;
@@ -117,9 +118,10 @@ namespace MailBee.Pop3Mail
         {
             var progress = new Progress(bytes =>
             {
-                if (MessageDataChunkReceived != null)
+                Pop3MessageDataChunkReceivedEventHandler handler = MessageDataChunkReceived;
+                if (handler != null)
                 {
-                    MessageDataChunkReceived(this, new Pop3MessageDataChunkReceivedEventArgs(bytes));
+                    _service.Raise(() => handler(this, new Pop3MessageDataChunkReceivedEventArgs(bytes)));
                 }
             });
             MimeMessage mime = Service.Run(() => _client.GetMessage(index - 1, _service.AbortToken, progress));

@@ -14,11 +14,11 @@ Public Module Mailbox
 
     ' A message from Ann, with a text/plain attachment when one is named.
     Public Function Raw(subject As String, body As String, Optional attachment As String = Nothing,
-                        Optional type As String = "text/plain") As String
+                        Optional type As String = "text/plain", Optional attached As String = "hello") As String
         Dim text = $"From: Ann <ann@example.test>{vbLf}To: reader@example.test{vbLf}Subject: {subject}{vbLf}MIME-Version: 1.0{vbLf}"
         If attachment Is Nothing Then Return text & $"Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}"
         Return text & $"Content-Type: multipart/mixed; boundary=b{vbLf}{vbLf}--b{vbLf}Content-Type: {type}{vbLf}{vbLf}{body}{vbLf}" &
-            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}hello{vbLf}--b--{vbLf}"
+            $"--b{vbLf}Content-Type: text/plain{vbLf}Content-Disposition: attachment; filename={attachment}{vbLf}{vbLf}{attached}{vbLf}--b--{vbLf}"
     End Function
 
     ' Empties the user's inbox and saves the messages into it.
