@@ -76,7 +76,7 @@ Partial Public Class FormMain
         '
         Me.buttonAbortAndClose.Location = New System.Drawing.Point(492, 2)
         Me.buttonAbortAndClose.Name = "buttonAbortAndClose"
-        Me.buttonAbortAndClose.Size = New System.Drawing.Size(96, 20)
+        Me.buttonAbortAndClose.Size = New System.Drawing.Size(96, 23)
         Me.buttonAbortAndClose.TabIndex = 22
         Me.buttonAbortAndClose.Text = "Abort and Close"
         '
@@ -93,7 +93,7 @@ Partial Public Class FormMain
         '
         Me.buttonGetMailList.Location = New System.Drawing.Point(288, 54)
         Me.buttonGetMailList.Name = "buttonGetMailList"
-        Me.buttonGetMailList.Size = New System.Drawing.Size(168, 20)
+        Me.buttonGetMailList.Size = New System.Drawing.Size(168, 23)
         Me.buttonGetMailList.TabIndex = 20
         Me.buttonGetMailList.Text = "Get List of Messages"
         '

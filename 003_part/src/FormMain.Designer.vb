@@ -159,7 +159,7 @@ Partial Class FormMain
 		' 
 		Me.buttonGetMailList.Location = New System.Drawing.Point(296, 86)
 		Me.buttonGetMailList.Name = "buttonGetMailList"
-		Me.buttonGetMailList.Size = New System.Drawing.Size(168, 20)
+		Me.buttonGetMailList.Size = New System.Drawing.Size(168, 23)
 		Me.buttonGetMailList.TabIndex = 22
 		Me.buttonGetMailList.Text = "Get List of Messages"
 		' 

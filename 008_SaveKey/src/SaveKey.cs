@@ -31,11 +31,10 @@ namespace SaveKey
 
         public override void Execute()
         {
-            // This is the directory of the running CLR, so a 32-bit and a 64-bit process edit
+            // This is the machine.config of the running CLR, so a 32-bit and a 64-bit process edit
             // different machine.config files.
-            string configDirectory = RuntimeEnvironment.GetRuntimeDirectory();
-            configDirectory = Path.Combine(configDirectory, "config");
-            string configFile = Path.Combine(configDirectory, "machine.config");
+            string configFile = RuntimeEnvironment.SystemConfigurationFile;
+            string configDirectory = Path.GetDirectoryName(configFile);
             if (File.Exists(configFile))
             {
                 // backup config file

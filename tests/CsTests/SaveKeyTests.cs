@@ -28,10 +28,25 @@ namespace CsTests
             return dir;
         }
 
+        // The value <type>.LicenseKey wherever savekey put it under HKLM\Software.
         public static string Read(string type)
         {
-            using (RegistryKey key = Registry.LocalMachine.OpenSubKey(@"Software\AllaVo\MailBee.NET Objects"))
-                return key == null ? null : (string)key.GetValue(type + ".LicenseKey");
+            using (RegistryKey software = Registry.LocalMachine.OpenSubKey("Software"))
+                return software == null ? null : Find(software, type + ".LicenseKey");
+        }
+
+        static string Find(RegistryKey key, string name)
+        {
+            if (key.GetValue(name) is string value)
+                return value;
+            foreach (string subName in key.GetSubKeyNames())
+                using (RegistryKey sub = key.OpenSubKey(subName))
+                {
+                    string found = Find(sub, name);
+                    if (found != null)
+                        return found;
+                }
+            return null;
         }
 
         public static void AssertSecured(string typed, string stored)
@@ -98,24 +113,21 @@ namespace CsTests
             Assert.Contains("Usage", err);
         }
 
-        // Runs savekey -m in a private mount namespace where a copy of Mono's runtime dir, with or without
-        // config/machine.config, is bound over the real one; hands back the copy's machine.config and .bak.
+        // Runs savekey -m in a private mount namespace where a copy of the folder of the machine.config that Mono
+        // reads, with or without that file, is bound over the real one; hands back the copy's machine.config and .bak.
         static int SaveToMachineConfig(bool withFile, out string stderr, out string saved, out string backup)
         {
-            string runtimeDir = RuntimeEnvironment.GetRuntimeDirectory().TrimEnd('/');
-            string temp = Store.TempDir(), copy = Path.Combine(temp, "rt"), config = Path.Combine(copy, "config");
+            string configDir = Path.GetDirectoryName(RuntimeEnvironment.SystemConfigurationFile);
+            string temp = Store.TempDir(), copy = Path.Combine(temp, "config");
             try
             {
-                Assert.Equal(0, Store.Run("cp", "-a \"" + runtimeDir + "\" \"" + copy + "\"", out _));
-                if (withFile)
-                {
-                    Directory.CreateDirectory(config);
-                    File.Copy(RuntimeEnvironment.SystemConfigurationFile, Path.Combine(config, "machine.config"));
-                }
-                int exit = Store.Run("unshare", "-m sh -c \"mount --bind '" + copy + "' '" + runtimeDir + "' && exec mono '"
+                Assert.Equal(0, Store.Run("cp", "-a \"" + configDir + "\" \"" + copy + "\"", out _));
+                if (!withFile)
+                    File.Delete(Path.Combine(copy, "machine.config"));
+                int exit = Store.Run("unshare", "-m sh -c \"mount --bind '" + copy + "' '" + configDir + "' && exec mono '"
                     + SaveKeyExe + "' -m MailBee.SmtpMail.Smtp " + Key + "\"", out stderr);
-                saved = withFile ? File.ReadAllText(Path.Combine(config, "machine.config")) : null;
-                backup = File.Exists(Path.Combine(config, "machine.config.bak")) ? File.ReadAllText(Path.Combine(config, "machine.config.bak")) : null;
+                saved = withFile ? File.ReadAllText(Path.Combine(copy, "machine.config")) : null;
+                backup = File.Exists(Path.Combine(copy, "machine.config.bak")) ? File.ReadAllText(Path.Combine(copy, "machine.config.bak")) : null;
                 return exit;
             }
             finally
@@ -138,7 +150,7 @@ namespace CsTests
         {
             Assert.NotEqual(0, SaveToMachineConfig(false, out string err, out _, out string backup));
             Assert.Null(backup);
-            Assert.Contains("Machine.config file not found in directory '" + RuntimeEnvironment.GetRuntimeDirectory().TrimEnd('/') + "/config'", err);
+            Assert.Contains("Machine.config file not found in directory '" + Path.GetDirectoryName(RuntimeEnvironment.SystemConfigurationFile) + "'", err);
         }
     }
 }
