@@ -9,12 +9,18 @@ Public Class Pop3Tests
         MailBee.License.LiftedForTests = True
     End Sub
 
+    ' POP3 Demo 1 for Windows (007) or POP3 Demo 2 (002) with user pop1.
+    Private Shared Function Start(program As String, password As String) As WinFormsDriver
+        Dim app As New WinFormsDriver("FormMain, " & program)
+        app.SetText(If(program = "POP3Demo2", "textBoxPop3User", "textBoxPop3UserName"), "pop1")
+        app.SetText("textBoxPop3Password", password)
+        Return app
+    End Function
+
     <Fact>
     Public Sub Pop3Demo1Win_ShowsNewestMessage()
         Fill("pop1", Raw("Older", "old"), Raw("Newer", "new body", "a.txt"))
-        Using app As New WinFormsDriver("FormMain, POP3Demo1Win")
-            app.SetText("textBoxPop3UserName", "pop1")
-            app.SetText("textBoxPop3Password", "secret")
+        Using app = Start("POP3Demo1Win", "secret")
             app.Click("buttonLastMessage")
             WinFormsDriver.WaitUntil(Function() app.Text("textBoxSubject") <> "")
             Assert.Equal("""Ann"" <ann@example.test>", app.Text("textBoxFrom"))
@@ -27,9 +33,7 @@ Public Class Pop3Tests
     <Fact>
     Public Sub Pop3Demo1Win_WrongPasswordThenEmptyMailbox()
         Fill("pop1")
-        Using app As New WinFormsDriver("FormMain, POP3Demo1Win")
-            app.SetText("textBoxPop3UserName", "pop1")
-            app.SetText("textBoxPop3Password", "wrong")
+        Using app = Start("POP3Demo1Win", "wrong")
             app.Click("buttonLastMessage")
             Assert.Contains("Authentication failed", WinFormsDriver.AnswerMessageBox())
             app.SetText("textBoxPop3Password", "secret")
@@ -87,10 +91,8 @@ Public Class Pop3Tests
     <Fact>
     Public Sub Pop3Demo2_ListsAndOpensMessages()
         Fill("pop1", Raw("One", "first"), Raw("Two", "second", "a.txt"), Raw("Three", "<p>html</p>", type:="text/html"))
-        Using app As New WinFormsDriver("FormMain, POP3Demo2")
+        Using app = Start("POP3Demo2", "secret")
             Dim list = app.Control(Of ListView)("listViewMsgs")
-            app.SetText("textBoxPop3User", "pop1")
-            app.SetText("textBoxPop3Password", "secret")
             app.Click("buttonGetMailList")
             Assert.Equal({"One-1", "Two0", "Three-1"}, Rows(app, list))
             Assert.Equal(1, app.Get(Function() list.StateImageList.Images.Count))
@@ -106,10 +108,8 @@ Public Class Pop3Tests
     <Fact>
     Public Sub Pop3Demo2_OpensALargeMessageShowingRisingByteCountsFromTheFormsThread()
         Fill("pop1", Raw("Big", "See the file.", "big.txt", attached:=String.Join(vbLf, Enumerable.Repeat(New String("x"c, 76), 52000))))
-        Using app As New WinFormsDriver("FormMain, POP3Demo2")
+        Using app = Start("POP3Demo2", "secret")
             Dim list = app.Control(Of ListView)("listViewMsgs")
-            app.SetText("textBoxPop3User", "pop1")
-            app.SetText("textBoxPop3Password", "secret")
             Dim seen = app.Record("labelStatus")
             app.Click("buttonGetMailList")
             Assert.Equal({"Big0"}, Rows(app, list))
@@ -129,9 +129,7 @@ Public Class Pop3Tests
     <Fact>
     Public Sub Pop3Demo2_EmptyInbox()
         Fill("pop1")
-        Using app As New WinFormsDriver("FormMain, POP3Demo2")
-            app.SetText("textBoxPop3User", "pop1")
-            app.SetText("textBoxPop3Password", "secret")
+        Using app = Start("POP3Demo2", "secret")
             app.Click("buttonGetMailList")
             Assert.Equal("Inbox contains no messages", WinFormsDriver.AnswerMessageBox())
             WinFormsDriver.WaitUntil(Function() app.Text("labelStatus") = "Completed successfully")

@@ -7,22 +7,31 @@ namespace MailBee.Mime
 {
     public class Attachment
     {
+        private readonly MimePart _part;
+
         internal Attachment(MimePart part)
         {
+            _part = part;
             Filename = part.FileName ?? string.Empty;
-            using (var content = new MemoryStream())
-            {
-                if (part.Content != null)
-                {
-                    part.Content.DecodeTo(content);
-                }
-                Size = (int)content.Length;
-            }
         }
 
         public string Filename { get; private set; }
 
-        public int Size { get; private set; }
+        // The decoded size, worked out only when asked for.
+        public int Size
+        {
+            get
+            {
+                using (var content = new MemoryStream())
+                {
+                    if (_part.Content != null)
+                    {
+                        _part.Content.DecodeTo(content);
+                    }
+                    return (int)content.Length;
+                }
+            }
+        }
     }
 
     public class AttachmentCollection : List<Attachment>
