@@ -9,9 +9,8 @@ Public Class FormViewMsg
         MyBase.New()
         InitializeComponent()
 
-        ' Must precede reading BodyPlainText; an HTML-only message then shows an empty body
-        ' instead of converted text.
-        msg.Parser.HtmlToPlainMode = MailBee.Mime.HtmlToPlainAutoConvert.None
+        ' Must precede reading BodyPlainText; an HTML-only message then shows its text.
+        msg.Parser.HtmlToPlainMode = MailBee.Mime.HtmlToPlainAutoConvert.IfNoPlain
         Me.textBoxFrom.Text = msg.From.AsString
         Me.textBoxTo.Text = msg.To.AsString
         Me.textBoxSubject.Text = msg.Subject

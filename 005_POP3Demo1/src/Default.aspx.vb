@@ -66,7 +66,9 @@ Public Class MainPage
 				Response.Write("Subject: " & mail.Subject & "<br>")
 				Response.Write("Date: " & mail.Date.ToString() & "<br>")
 				Response.Write("<br>")
-				Response.Write(mail.BodyHtmlText)
+				Dim htmlProcessor As New MailBee.Html.Processor()
+				htmlProcessor.Dom.OuterHtml = mail.BodyHtmlText
+				Response.Write(htmlProcessor.Dom.Process(MailBee.Html.RuleSet.GetSafeHtmlRules(), Nothing))
 
 				' Some variables.
 				Dim i As Integer

@@ -79,7 +79,7 @@ namespace SMIMEDemo
 				{
 					MailBee.Mime.MailMessage inMsg = imap.DownloadEntireMessage(imap.MessageCount, false);
 					inMsg.Parser.HeadersAsHtml = true;
-					inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.DoNotAutoConvert;
+					inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml;
 					inMsg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.FormatEmails;
 
 					Response.Write("Is encrypted: " + (inMsg.IsEncrypted ? "Yes" : "No") + "<br>");
@@ -100,7 +100,7 @@ namespace SMIMEDemo
 							certStoreType, this.TextBox_PfxPassword.Text);
 						inMsg = smime.Decrypt(inMsg, new MailBee.Security.CertificateStore[] {prStore}).DecryptedMessage;
 						inMsg.Parser.HeadersAsHtml = true;
-						inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.DoNotAutoConvert;
+						inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml;
 						inMsg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.FormatEmails;
 					}
 					if(inMsg.IsSigned) 

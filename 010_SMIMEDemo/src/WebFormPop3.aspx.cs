@@ -77,7 +77,7 @@ namespace SMIMEDemo
 				{
 					MailBee.Mime.MailMessage inMsg = pop3.DownloadEntireMessage(pop3.InboxMessageCount); // The last message is the latest (message 1 is the oldest)
 					inMsg.Parser.HeadersAsHtml = true;
-					inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.DoNotAutoConvert;
+					inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml;
 					inMsg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.FormatEmails;
 
 					Response.Write("Is encrypted: " + (inMsg.IsEncrypted ? "Yes" : "No") + "<br>");
@@ -98,7 +98,7 @@ namespace SMIMEDemo
 							certStoreType, this.TextBox_PfxPassword.Text);
 						inMsg = smime.Decrypt(inMsg, new MailBee.Security.CertificateStore[] {prStore}).DecryptedMessage;
 						inMsg.Parser.HeadersAsHtml = true;
-						inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.DoNotAutoConvert;
+						inMsg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml;
 						inMsg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.FormatEmails;
 					}
 					if(inMsg.IsSigned) 

@@ -101,7 +101,7 @@ namespace SMIMEDemo
 						}
 					if(!bFound) // no private key found in the store for the message signer
 						{
-						Response.Write("<font color=\"red\">No private certificate found for the sender (" + smtp.Message.From.Email + ").</font>");
+						Response.Write("<font color=\"red\">No private certificate found for the sender (" + Server.HtmlEncode(smtp.Message.From.Email) + ").</font>");
 						return;
 					}
 				}

@@ -46,7 +46,7 @@ Public Class WebFormImap
 
             Try
                 portNumber = Integer.Parse(TextBox_PortNumber.Text)
-            Catch fe As FormatException
+            Catch fe As Exception When TypeOf fe Is FormatException OrElse TypeOf fe Is OverflowException
                 Response.Write("<font color=""red"">Invalid port number. " & fe.Message & "</font>")
                 Return
             End Try
@@ -80,7 +80,9 @@ Public Class WebFormImap
                 Response.Write("Date: " & ml.Date.ToString & "<br>")
                 Response.Write("<br>")
 
-                Response.Write(ml.BodyHtmlText)
+                Dim htmlProcessor As New MailBee.Html.Processor()
+                htmlProcessor.Dom.OuterHtml = ml.BodyHtmlText
+                Response.Write(htmlProcessor.Dom.Process(MailBee.Html.RuleSet.GetSafeHtmlRules(), Nothing))
 
                 If ml.Attachments.Count > 0 Then
                     Response.Write("<p>Attachments:<br>")
@@ -88,7 +90,7 @@ Public Class WebFormImap
                     Dim i As Integer
                     For i = 0 To ml.Attachments.Count - 1
                         Dim a As Attachment = ml.Attachments(i)
-                        Response.Write(a.Filename & " [" & CStr(a.Size) & " bytes]")
+                        Response.Write(Server.HtmlEncode(a.Filename) & " [" & CStr(a.Size) & " bytes]")
                         Response.Write("<br>")
                     Next
 

@@ -57,7 +57,7 @@ Public Class WebFormSmtp
 
             Try
                 srv.Port = Integer.Parse(TextBox_PortNumber.Text)
-            Catch ex As FormatException
+            Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is OverflowException
                 Response.Write("<font color=""red"">Invalid port number. " & ex.Message & "</font>")
                 Return
             End Try

@@ -24,12 +24,12 @@ namespace CsTests
 
         public SMIMEDemoTests(SMIMEDemoApp app) { this.app = app; }
 
-        private string Send(bool encrypt = true, string pfxPassword = "smime2", string to = "smime1@example.test")
+        private string Send(bool encrypt = true, string pfxPassword = "smime2", string to = "smime1@example.test", string from = "smime2@example.test")
         {
             Mailbox.Clear("smime1");
             app.Get("WebFormSmtp.aspx");
             var fields = new Dictionary<string, string> {
-                ["TextBox_ServerName"] = "127.0.0.1", ["TextBox_From"] = "smime2@example.test", ["TextBox_To"] = to,
+                ["TextBox_ServerName"] = "127.0.0.1", ["TextBox_From"] = from, ["TextBox_To"] = to,
                 ["TextBox_Subject"] = "Signed news", ["TextBox_Body"] = "Hello", ["CheckBox_Sign"] = "on",
                 ["TextBox_PrivateFilename"] = app.Certs + "/smime2.pfx", ["TextBox_PrivatePfxPassword"] = pfxPassword,
                 ["DropDownList_PublicFileType"] = "file", ["TextBox_PublicFilename"] = app.Certs + "/smime1.cer" };
@@ -68,6 +68,7 @@ namespace CsTests
                 Assert.Contains("Is encrypted: Yes<br>", html);
                 Assert.Contains("Signature is valid.", html);
                 Assert.Contains("From: smime2@example.test<br>To: smime1@example.test<br>Subject: Signed news<br>", html);
+                Assert.Contains("Hello", html);
             }
             Assert.Contains("Signature is invalid because: TrustedRoot.", Read("WebFormPop3.aspx", ca: ""));
         }
@@ -80,6 +81,7 @@ namespace CsTests
             string html = Read("WebFormImap.aspx");
             Assert.Contains("Is encrypted: No<br>", html);
             Assert.Contains("Signature is valid.", html);
+            Assert.Contains("Hello", html);
         }
 
         [Fact]
@@ -89,6 +91,10 @@ namespace CsTests
         [Fact]
         public void RecipientWithoutCertificateIsNamed() =>
             Assert.Contains("No certificate found for smime2@example.test recipient.", Send(to: "smime1@example.test, smime2@example.test"));
+
+        [Fact]
+        public void SenderWithoutPrivateCertificateIsNamed() =>
+            Assert.Contains("No private certificate found for the sender (q&amp;a@example.test).", Send(from: "q&a@example.test"));
 
         [Fact]
         public void StoreWithoutRecipientsKeyCannotDecrypt()

@@ -58,6 +58,10 @@ Public Class Pop3Tests
             Assert.Contains("Subject: Q&amp;A<br>", html)
             Assert.Contains("See <a href=""http://example.test/page"">http://example.test/page</a>", html)
             Assert.Contains("a.txt [5 bytes]", html)
+            Fill("pop2", Raw("Page", "<p>Safe <b>part</b><script>alert(1)</script></p>", type:="text/html"))
+            html = Download(web, "secret")
+            Assert.Contains("<p>Safe <b>part</b></p>", html)
+            Assert.DoesNotContain("alert(1)", html)
         End Using
     End Sub
 
@@ -101,7 +105,7 @@ Public Class Pop3Tests
             Assert.Equal({"Three-1", "Two0", "One-1"}, Rows(app, list))
             Assert.Equal({"Two", "second", "a.txt;"}, Open(app, list, 1))
             WinFormsDriver.WaitUntil(Function() app.Get(Function() list.Enabled))
-            Assert.Equal({"Three", "", ""}, Open(app, list, 0))
+            Assert.Equal({"Three", "html", ""}, Open(app, list, 0))
         End Using
     End Sub
 

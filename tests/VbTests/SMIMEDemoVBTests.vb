@@ -53,6 +53,7 @@ Public Class SMIMEDemoVBTests
             Assert.Contains("Is encrypted: Yes<br>", html)
             Assert.Contains("Signature is valid.", html)
             Assert.Contains("From: smime1@example.test<br>To: smime2@example.test<br>Subject: Signed news<br>", html)
+            Assert.Contains("Hello", html)
         Next
         Assert.Contains("Signature is invalid because: TrustedRoot.", Read("IMAP.aspx", ca:=""))
     End Sub
@@ -64,6 +65,7 @@ Public Class SMIMEDemoVBTests
         Dim html = Read("WebFormPop3.aspx")
         Assert.Contains("Is encrypted: No<br>", html)
         Assert.Contains("Signature is valid.", html)
+        Assert.Contains("Hello", html)
     End Sub
 
     <Fact>
@@ -74,6 +76,11 @@ Public Class SMIMEDemoVBTests
     <Fact>
     Public Sub RecipientWithoutCertificateIsNamed()
         Assert.Contains("No certificate found for smime1@example.test recipient.", Send(to:="smime2@example.test, smime1@example.test"))
+    End Sub
+
+    <Fact>
+    Public Sub SenderWithoutPrivateCertificateIsNamed()
+        Assert.Contains("No private certificate found for the sender (q&amp;a@example.test).", Send(from:="q&a@example.test"))
     End Sub
 
     <Fact>
@@ -91,12 +98,13 @@ Public Class SMIMEDemoVBTests
     End Sub
 
     <Fact>
-    Public Sub UnsafeHtmlLosesItsScript()
-        Mailbox.Clear("smime2")
-        Mailbox.Put("smime2", "From: a@example.test" & vbCrLf & "Subject: Page" & vbCrLf & "Content-Type: text/html" & vbCrLf & vbCrLf &
-                    "<p>Safe <b>part</b><script>alert(1)</script></p>" & vbCrLf)
-        Dim html = Read("WebFormPop3.aspx")
-        Assert.Contains("<p>Safe <b>part</b></p>", html)
-        Assert.DoesNotContain("script", html)
+    Public Sub UnsafeHtmlLosesItsScriptAndAttachmentNamesAreEncoded()
+        Fill("smime2", Raw("Page", "<p>Safe <b>part</b><script>alert(1)</script></p>", "Q&A.txt", type:="text/html"))
+        For Each page In {"WebFormPop3.aspx", "IMAP.aspx"}
+            Dim html = Read(page)
+            Assert.Contains("<p>Safe <b>part</b></p>", html)
+            Assert.DoesNotContain("script", html)
+            Assert.Contains("Q&amp;A.txt [5 bytes]", html)
+        Next
     End Sub
 End Class

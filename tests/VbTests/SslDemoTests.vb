@@ -83,17 +83,16 @@ Public Class SslDemoTests
     <InlineData("WebFormImap.aspx", "993", False, False, "localhost")>
     <InlineData("WebFormImap.aspx", "143", True, True, "127.0.0.1")>
     Public Sub NewestMessageShown(page As String, port As String, tls As Boolean, showCert As Boolean, host As String)
-        Mailbox.Clear("ssl2")
-        For Each subject In {"Older one", "Newest one"}
-            Mailbox.Put("ssl2", "From: ssl1@example.test" & vbCrLf & "To: ssl2@example.test" & vbCrLf & "Subject: " & subject &
-                        vbCrLf & vbCrLf & "Body of " & subject & vbCrLf)
-        Next
+        Mailbox.Fill("ssl2", Raw("Older one", "Body of Older one"),
+                     Raw("Newest one", "<p>Body of Newest one</p><script>alert(1)</script>", "Q&A.txt", type:="text/html"))
         app.Get(page)
         app.Post(page, Fields("TextBox_LicenseKey", "any", "TextBox_ServerName", host, "TextBox_PortNumber", port,
             "CheckBox_TLS", Check(tls), "CheckBox_ShowServerCert", Check(showCert),
             "TextBox_AccountName", "ssl2", "TextBox_AccountPassword", "secret"), "Button_DownloadMail")
         Assert.Contains("Subject: Newest one<br>", app.Html)
-        Assert.Contains("Body of Newest one", app.Html)
+        Assert.Contains("<p>Body of Newest one</p>", app.Html)
+        Assert.DoesNotContain("alert(1)", app.Html)
+        Assert.Contains("Q&amp;A.txt [5 bytes]", app.Html)
         Assert.DoesNotContain("Older one", app.Html)
         AssertCertificateReport(showCert, host)
     End Sub

@@ -78,8 +78,8 @@ Public Class WebFormImap
                 ' Set ShowHeadersAsHtml to true not to care about Unicode conversion.
                 mess.Parser.HeadersAsHtml = True
 
-                ' Turn off auto-conversion depending on PlainToHtmlAutoConvert and PlainToHtmlConvertOptions settings.
-                mess.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.Off
+                ' Convert a plain-text body to HTML as PlainToHtmlAutoConvert and PlainToHtmlConvertOptions settings say.
+                mess.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.IfNoHtml
                 mess.Parser.PlainToHtmlOptions = PlainToHtmlConvertOptions.ProcessUrls
 
                 Response.Write("Is encrypted: " & IIf(mess.IsEncrypted, "Yes", "No") & "<br>")
@@ -105,8 +105,8 @@ Public Class WebFormImap
                     ' Set ShowHeadersAsHtml to true not to care about Unicode conversion.
                     mess.Parser.HeadersAsHtml = True
 
-                    ' Turn off auto-conversion depending on PlainToHtmlAutoConvert and PlainToHtmlConvertOptions settings.
-                    mess.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.Off
+                    ' Convert a plain-text body to HTML as PlainToHtmlAutoConvert and PlainToHtmlConvertOptions settings say.
+                    mess.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.IfNoHtml
                     mess.Parser.PlainToHtmlOptions = PlainToHtmlConvertOptions.ProcessUrls
                 End If
 
@@ -171,7 +171,7 @@ Public Class WebFormImap
                     For i As Integer = 0 To mess.Attachments.Count - 1
                         Dim Attachment As Attachment = mess.Attachments(i)
 
-                        Response.Write(Attachment.Filename & " [" & Attachment.Size & " bytes]")
+                        Response.Write(Server.HtmlEncode(Attachment.Filename) & " [" & Attachment.Size & " bytes]")
                         Response.Write("<br>")
                     Next
                     Response.Write("</p>")

@@ -52,7 +52,7 @@ Namespace SMIMEDemo
 
 					' Render the message to HTML
 					msg.Parser.HeadersAsHtml = True
-					msg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.NoConversion
+					msg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml
 					msg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.ConvertCRLFToBR
 
 					' Is the message encrypted?
@@ -77,7 +77,7 @@ Namespace SMIMEDemo
 						' Any decrypted HTML message on the Internet is expected to look reasonable, that's why
 						' we now switch to text/html stuff after decryption.
 						msg.Parser.HeadersAsHtml = True
-						msg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.NoConversion
+						msg.Parser.PlainToHtmlMode = MailBee.Mime.PlainToHtmlAutoConvert.IfNoHtml
 						msg.Parser.PlainToHtmlOptions = MailBee.Mime.PlainToHtmlConvertOptions.ConvertCRLFToBR
 					End If
 

@@ -80,7 +80,7 @@ Namespace SMIMEDemo
 					Next senderCert
 
 					If (Not foundPvtKey) Then
-						Response.Write("<font color=""red"">No private certificate found for the sender (" + smtp.Message.From.Email + ").</font>")
+						Response.Write("<font color=""red"">No private certificate found for the sender (" + Server.HtmlEncode(smtp.Message.From.Email) + ").</font>")
 						Exit Sub
 					End If
 				End If
