@@ -210,8 +210,8 @@ Public Class FormMain
 		Try
 			imp.EndConnect()
 			Invoke(New UpdateUIDelegate(AddressOf UpdateControlText), New Object() {labelStatus, "Logging in an account..."})
-			Dim authMethod As AuthenticationMethods = CType(IIf(checkBoxTrySecureAuth.Checked, CType(1023, AuthenticationMethods), _
-				CType(1, AuthenticationMethods)), AuthenticationMethods)
+			Dim authMethod As AuthenticationMethods = CType(IIf(checkBoxTrySecureAuth.Checked, AuthenticationMethods.Auto, _
+				AuthenticationMethods.Regular), AuthenticationMethods)
 			imp.Login(textBoxImapUser.Text, textBoxImapPassword.Text, authMethod)
 			Invoke(New UpdateUIDelegate(AddressOf UpdateControlText), New Object() {labelStatus, "Selecting Inbox..."})
 			imp.SelectFolder("Inbox")
@@ -232,7 +232,7 @@ Public Class FormMain
 				AddHandler imp.EnvelopeDownloaded, New ImapEnvelopeDownloadedEventHandler(AddressOf OnEnvelopeDownloaded)
 				Try
 					' Download envelopes all at once
-					envelopes = imp.DownloadEnvelopes(uids.ToString(), True, CType(31, EnvelopeParts), 0)
+					envelopes = imp.DownloadEnvelopes(uids.ToString(), True, EnvelopeParts.All, 0)
 				Finally
 					RemoveHandler imp.EnvelopeDownloaded, New ImapEnvelopeDownloadedEventHandler(AddressOf OnEnvelopeDownloaded)
 				End Try
@@ -295,8 +295,8 @@ Public Class FormMain
 		Try
 			imp.EndConnect()
 			Invoke(New UpdateUIDelegate(AddressOf UpdateControlText), New Object() {labelStatus, "Logging in an account..."})
-			Dim authMethod As AuthenticationMethods = CType(IIf(checkBoxTrySecureAuth.Checked, CType(1023, AuthenticationMethods), _
-				CType(1, AuthenticationMethods)), AuthenticationMethods)
+			Dim authMethod As AuthenticationMethods = CType(IIf(checkBoxTrySecureAuth.Checked, AuthenticationMethods.Auto, _
+				AuthenticationMethods.Regular), AuthenticationMethods)
 			imp.Login(textBoxImapUser.Text, textBoxImapPassword.Text, authMethod)
 			Invoke(New UpdateUIDelegate(AddressOf UpdateControlText), New Object() {labelStatus, "Selecting Inbox..."})
 			imp.SelectFolder("Inbox")

@@ -37,9 +37,9 @@ Public Class WebFormImap
             imp = New Imap()
 
             If CheckBox_TLS.Checked Then
-                imp.SslMode = CType(2, SslStartupMode)
+                imp.SslMode = SslStartupMode.UseStartTls
             Else
-                imp.SslMode = CType(1, SslStartupMode)
+                imp.SslMode = SslStartupMode.OnConnect
             End If
 
             Dim portNumber As Integer
@@ -62,7 +62,7 @@ Public Class WebFormImap
             End If
 
             imp.Login(TextBox_AccountName.Text, TextBox_AccountPassword.Text, _
-                CType(1023, AuthenticationMethods), CType(4, AuthenticationOptions), Nothing)
+                AuthenticationMethods.All, AuthenticationOptions.AllowProtectedPasswordAuthentication, Nothing)
 
             imp.SelectFolder("Inbox")
 
@@ -71,8 +71,8 @@ Public Class WebFormImap
                 Dim ml As MailMessage = imp.DownloadEntireMessage(imp.MessageCount, False)
 
                 ml.Parser.HeadersAsHtml = True
-                ml.Parser.PlainToHtmlMode = CType(0, PlainToHtmlAutoConvert)
-                ml.Parser.PlainToHtmlOptions = CType(1, PlainToHtmlConvertOptions)
+                ml.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.IfNoHtml
+                ml.Parser.PlainToHtmlOptions = PlainToHtmlConvertOptions.UriToLink
 
                 Response.Write("From: " & ml.From.ToString & "<br>")
                 Response.Write("To: " & ml.To.ToString & "<br>")

@@ -36,9 +36,9 @@ Public Class WebFormPop3
             pop = New Pop3()
 
             If CheckBox_TLS.Checked Then
-                pop.SslMode = CType(2, SslStartupMode)
+                pop.SslMode = SslStartupMode.UseStartTls
             Else
-                pop.SslMode = CType(1, SslStartupMode)
+                pop.SslMode = SslStartupMode.OnConnect
             End If
 
             Dim portNumber As Integer
@@ -60,15 +60,15 @@ Public Class WebFormPop3
                 Response.Write(Common.DisplayServerCertInfo(Server, TextBox_LicenseKey.Text, pop.SslCertificates) & "<br><br>")
             End If
 
-            pop.Login(TextBox_AccountName.Text, TextBox_AccountPassword.Text, CType(1023, AuthenticationMethods), CType(4, AuthenticationOptions), Nothing)
+            pop.Login(TextBox_AccountName.Text, TextBox_AccountPassword.Text, AuthenticationMethods.All, AuthenticationOptions.AllowProtectedPasswordAuthentication, Nothing)
 
             If pop.InboxMessageCount > 0 Then
 
                 Dim ml As MailMessage = pop.DownloadEntireMessage(pop.InboxMessageCount)
 
                 ml.Parser.HeadersAsHtml = True
-                ml.Parser.PlainToHtmlMode = CType(0, PlainToHtmlAutoConvert)
-                ml.Parser.PlainToHtmlOptions = CType(1, PlainToHtmlConvertOptions)
+                ml.Parser.PlainToHtmlMode = PlainToHtmlAutoConvert.IfNoHtml
+                ml.Parser.PlainToHtmlOptions = PlainToHtmlConvertOptions.UriToLink
 
                 Response.Write("From: " & ml.From.ToString & "<br>")
                 Response.Write("To: " & ml.To.ToString & "<br>")

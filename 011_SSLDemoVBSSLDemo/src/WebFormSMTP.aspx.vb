@@ -50,9 +50,9 @@ Public Class WebFormSmtp
             srv.Name = TextBox_ServerName.Text
 
             If CheckBox_TLS.Checked Then
-                srv.SslMode = CType(2, SslStartupMode)
+                srv.SslMode = SslStartupMode.UseStartTls
             Else
-                srv.SslMode = CType(1, SslStartupMode)
+                srv.SslMode = SslStartupMode.OnConnect
             End If
 
             Try
@@ -63,8 +63,8 @@ Public Class WebFormSmtp
             End Try
 
             If CheckBox_UseAuthentication.Checked Then
-                srv.AuthMethods = CType(1023, AuthenticationMethods)
-                srv.AuthOptions = CType(4, AuthenticationOptions)
+                srv.AuthMethods = AuthenticationMethods.All
+                srv.AuthOptions = AuthenticationOptions.AllowProtectedPasswordAuthentication
                 srv.AccountName = TextBox_User.Text
                 srv.Password = TextBox_Password.Text
             End If

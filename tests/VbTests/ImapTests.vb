@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
-' Jobs 5, 6 (003) and 7 (004) against tests/mailservers, which must be started.
+' IMAP Demo 2 (003) and IMAP Demo 1 (004) against tests/mailservers, which must be started.
 <Collection("WinForms")>
 Public Class ImapTests
     Public Sub New()
@@ -84,7 +84,7 @@ Public Class ImapTests
         imp.SelectFolder("Inbox")
         Dim uids = imp.Search(True, "ALL", Nothing).ToString()
         AddHandler imp.EnvelopeDownloaded, Sub() imp.Abort()
-        Assert.Throws(Of MailBee.MailBeeException)(Function() imp.DownloadEnvelopes(uids, True, CType(31, MailBee.ImapMail.EnvelopeParts), 0))
+        Assert.Throws(Of MailBee.MailBeeException)(Function() imp.DownloadEnvelopes(uids, True, MailBee.ImapMail.EnvelopeParts.All, 0))
     End Sub
 
     <Fact>

@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Xunit
 
-' Jobs 3, 4 (002), 8 (005) and 12 (007) against tests/mailservers, which must be started.
+' POP3 Demo 2 (002), POP3 Demo 1 for the web (005) and for Windows (007) against tests/mailservers, which must be started.
 <Collection("WinForms")>
 Public Class Pop3Tests
     Public Sub New()

@@ -64,7 +64,7 @@ Public Class WebFormImap
             Imap1.Connect(TextBox_ServerName.Text)
 
             ' Authenticate.
-            Imap1.Login(TextBox_AccountName.Text, TextBox_AccountPassword.Text, AuthenticationMethods.All, CType(4, AuthenticationOptions), Nothing)
+            Imap1.Login(TextBox_AccountName.Text, TextBox_AccountPassword.Text, AuthenticationMethods.All, AuthenticationOptions.AllowProtectedPasswordAuthentication, Nothing)
 
             ' Select "Inbox" IMAP folder.
             Imap1.SelectFolder("Inbox")
@@ -85,20 +85,19 @@ Public Class WebFormImap
                 Response.Write("Is encrypted: " & IIf(mess.IsEncrypted, "Yes", "No") & "<br>")
                 If mess.IsEncrypted Then
                     ' Let's assume it's encrypted with a certificate having RSA private key.
-                    Dim pfxCertStoreType As CertStoreType = CertStoreType.WinCurrentUserMy
+                    Dim privateStoreType As CertStoreType = CertStoreType.WinCurrentUserMy
 
                     Dim myDecryptStore As CertificateStore
-                    Dim st As String = DropDownList_PrivateCertStoreType.SelectedValue
-                    Select Case st
+                    Select Case DropDownList_PrivateCertStoreType.SelectedValue
                         Case "system"
-                            pfxCertStoreType = CertStoreType.WinCurrentUserMy
+                            privateStoreType = CertStoreType.WinCurrentUserMy
                             Exit Select
                         Case "pfx"
-                            pfxCertStoreType = CertStoreType.FileStoreFile
+                            privateStoreType = CertStoreType.FileStoreFile
                             Exit Select
                     End Select
 
-                    myDecryptStore = New CertificateStore(TextBox_PrivateCertStoreLocation.Text, pfxCertStoreType, _
+                    myDecryptStore = New CertificateStore(TextBox_PrivateCertStoreLocation.Text, privateStoreType, _
                      TextBox_PfxPassword.Text)
                     mess = Smime1.Decrypt(mess, New CertificateStore() {myDecryptStore}).DecryptedMessage
 
