@@ -270,15 +270,15 @@ namespace SaveKeyWinApp
 				if(this.ValidateTextBox(textBox_trial, true))
 				{
 					// In trial mode the same key text is stored for all five product types.
-					licenseKeys[0].typeFullName = "MailBee.SmtpMail.Smtp";
+					licenseKeys[0].typeFullName = StringConstants.SmtpFullName;
 					licenseKeys[0].licenseKey = textBox_trial.Text;
-					licenseKeys[1].typeFullName = "MailBee.Pop3Mail.Pop3";
+					licenseKeys[1].typeFullName = StringConstants.Pop3FullName;
 					licenseKeys[1].licenseKey = textBox_trial.Text;
-					licenseKeys[2].typeFullName = "MailBee.ImapMail.Imap";
+					licenseKeys[2].typeFullName = StringConstants.ImapFullName;
 					licenseKeys[2].licenseKey = textBox_trial.Text;
-					licenseKeys[3].typeFullName = "MailBee.Security.Powerup";
+					licenseKeys[3].typeFullName = StringConstants.PowerupFullName;
 					licenseKeys[3].licenseKey = textBox_trial.Text;
-					licenseKeys[4].typeFullName = "MailBee.AntiSpam.BayesFilter";
+					licenseKeys[4].typeFullName = StringConstants.AntiSpamFullName;
 					licenseKeys[4].licenseKey = textBox_trial.Text;
 				}
 				else
@@ -301,7 +301,7 @@ namespace SaveKeyWinApp
 				{
 					// This check is needed because ValidateTextBox accepts empty boxes in
 					// permanent mode; without it, a save with every box empty would go ahead.
-					MessageBox.Show("Your must input valid license key!", "Save Key", MessageBoxButtons.OK, MessageBoxIcon.Information);
+					MessageBox.Show(StringConstants.InputLicenseKey, StringConstants.MessageBoxCaption, MessageBoxButtons.OK, MessageBoxIcon.Information);
 					return;
 				}
 
@@ -309,7 +309,7 @@ namespace SaveKeyWinApp
 				// is written unless every non-empty box is valid.
 				if(this.ValidateTextBox(textBox_smtpLicenseKey, false))
 				{
-					licenseKeys[0].typeFullName = "MailBee.SmtpMail.Smtp";
+					licenseKeys[0].typeFullName = StringConstants.SmtpFullName;
 					licenseKeys[0].licenseKey = textBox_smtpLicenseKey.Text;
 				}
 				else
@@ -319,7 +319,7 @@ namespace SaveKeyWinApp
 
 				if(this.ValidateTextBox(textBox_pop3LicenseKey, false))
 				{
-					licenseKeys[1].typeFullName = "MailBee.Pop3Mail.Pop3";
+					licenseKeys[1].typeFullName = StringConstants.Pop3FullName;
 					licenseKeys[1].licenseKey = textBox_pop3LicenseKey.Text;
 				}
 				else
@@ -329,7 +329,7 @@ namespace SaveKeyWinApp
 
 				if(this.ValidateTextBox(textBox_imapLicenseKey, false))
 				{
-					licenseKeys[2].typeFullName = "MailBee.ImapMail.Imap";
+					licenseKeys[2].typeFullName = StringConstants.ImapFullName;
 					licenseKeys[2].licenseKey = textBox_imapLicenseKey.Text;
 				}
 				else
@@ -339,7 +339,7 @@ namespace SaveKeyWinApp
 
 				if(this.ValidateTextBox(textBox_powerupLicenseKey, false))
 				{
-					licenseKeys[3].typeFullName = "MailBee.Security.Powerup";
+					licenseKeys[3].typeFullName = StringConstants.PowerupFullName;
 					licenseKeys[3].licenseKey = textBox_powerupLicenseKey.Text;
 				}
 				else
@@ -349,7 +349,7 @@ namespace SaveKeyWinApp
 
 				if(this.ValidateTextBox(textBox_antispamLicenseKey, false))
 				{
-					licenseKeys[4].typeFullName = "MailBee.AntiSpam.BayesFilter";
+					licenseKeys[4].typeFullName = StringConstants.AntiSpamFullName;
 					licenseKeys[4].licenseKey = textBox_antispamLicenseKey.Text;
 				}
 				else
@@ -362,7 +362,7 @@ namespace SaveKeyWinApp
 			try
 			{
 				command.Execute();
-				MessageBox.Show("License key(s) successfully saved in registry.", "Save Key", MessageBoxButtons.OK, MessageBoxIcon.Information);
+				MessageBox.Show(StringConstants.OperationSuccessful, StringConstants.MessageBoxCaption, MessageBoxButtons.OK, MessageBoxIcon.Information);
 			}
 			catch(Exception ex)
 			{
@@ -380,12 +380,12 @@ namespace SaveKeyWinApp
 			ArrayList errorDesc = MailBee.SaveKeyLib.SaveLicenseKeyCommand.GetErrorDesc(ex);
 
 			// Compose message to show.
-			string msg = string.Format("Failed to store the license key in the registry.\r\n\r\nReason: {0}", errorDesc[0]);
+			string msg = string.Format(StringConstants.ExceptionInfo, errorDesc[0]);
 			// errorDesc[0] is always read; a second entry is optional detail.
 			if(errorDesc.Count > 1)
 				msg += ("\r\n\r\nDetailed Reason: " + errorDesc[1]);
 
-			MessageBox.Show(msg, "Save Key", MessageBoxButtons.OK, MessageBoxIcon.Error);
+			MessageBox.Show(msg, StringConstants.MessageBoxCaption, MessageBoxButtons.OK, MessageBoxIcon.Error);
 		}
 
 		private bool ValidateTextBox(TextBox tb, bool failOnEmpty)
@@ -399,7 +399,7 @@ namespace SaveKeyWinApp
 					// Focus moves before the message box opens, so the user lands back on the box
 					// that failed.
 					tb.Focus();
-					MessageBox.Show("Your must input valid license key!", "Save Key", MessageBoxButtons.OK, MessageBoxIcon.Information);
+					MessageBox.Show(StringConstants.InputLicenseKey, StringConstants.MessageBoxCaption, MessageBoxButtons.OK, MessageBoxIcon.Information);
 					return false;
 				}
 			}
