@@ -17,7 +17,6 @@ Public Class FormMain
     End Sub
 
     Private imp As Imap = Nothing
-    Private msg As System.Windows.Forms.Message
 
     Private Sub buttonLastMessage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles buttonLastMessage.Click
         If (InitializeMailBee()) Then

@@ -89,18 +89,18 @@ Namespace SMIMEDemo
 				If (CheckBox_Encrypt.Checked) Then
 
 					' Determine the type of the target certificate store
-					Dim [ctype] As MailBee.Security.CertStoreType = MailBee.Security.CertStoreType.FileCert
+					Dim pubStoreType As MailBee.Security.CertStoreType = MailBee.Security.CertStoreType.FileCert
 					Select Case DropDownList_PublicFileType.SelectedValue
 						Case "file"
-							[ctype] = MailBee.Security.CertStoreType.FileCert
+							pubStoreType = MailBee.Security.CertStoreType.FileCert
 						Case "pfx"
-							[ctype] = MailBee.Security.CertStoreType.PfxFile
+							pubStoreType = MailBee.Security.CertStoreType.PfxFile
 					End Select
 
 					' Load certificates' store
 					Dim pubStore As New MailBee.Security.CertificateStore( _
 						TextBox_PublicFilename.Text, _
-						[ctype], _
+						pubStoreType, _
 						TextBox_PublicPfxPassword.Text)
 
 					' Make sure all the recipients of the message have appropriate public certificates
@@ -111,16 +111,16 @@ Namespace SMIMEDemo
 						Response.Write("<font color=""red"">No recipients specified.</font>")
 						Exit Sub
 					End If
-					Dim allRecipient As MailBee.Mime.EmailAddress
-					For Each allRecipient In allRecipients
-						Dim allRecipientPubCertificateCollection As MailBee.Security.CertificateCollection = _
-							pubStore.FindCertificates(allRecipient.Email, MailBee.Security.CertificateFields.EmailAddress)
-						If (allRecipientPubCertificateCollection.Count = 0) Then
-							Response.Write("<font color=""red"">No certificate found for " + Server.HtmlEncode(allRecipient.Email) + " recipient.</font>")
+					Dim recipient As MailBee.Mime.EmailAddress
+					For Each recipient In allRecipients
+						Dim recipientCertificates As MailBee.Security.CertificateCollection = _
+							pubStore.FindCertificates(recipient.Email, MailBee.Security.CertificateFields.EmailAddress)
+						If (recipientCertificates.Count = 0) Then
+							Response.Write("<font color=""red"">No certificate found for " + Server.HtmlEncode(recipient.Email) + " recipient.</font>")
 							Exit Sub
 						End If
-						certBucket.Add(allRecipientPubCertificateCollection(0))
-					Next allRecipient
+						certBucket.Add(recipientCertificates(0))
+					Next recipient
 
 					' Encrypt the message
 					smtp.Message = smime.Encrypt(smtp.Message, certBucket)

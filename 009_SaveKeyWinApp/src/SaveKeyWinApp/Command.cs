@@ -45,15 +45,15 @@ namespace SaveKeyWinApp
 
         private void SaveToRegistryWithConsoleProcess(string typeName, string licenseKey)
         {
-            ProcessStartInfo r = new ProcessStartInfo();
-            r.FileName = "savekey.exe";
+            ProcessStartInfo startInfo = new ProcessStartInfo();
+            startInfo.FileName = "savekey.exe";
             // Both arguments are quoted so names or keys with spaces stay single arguments.
-            r.Arguments = string.Format("-r {0} {1}", QuoteArgument(typeName), QuoteArgument(licenseKey));
-            r.WindowStyle = ProcessWindowStyle.Hidden;
+            startInfo.Arguments = string.Format("-r {0} {1}", QuoteArgument(typeName), QuoteArgument(licenseKey));
+            startInfo.WindowStyle = ProcessWindowStyle.Hidden;
 
             try
             {
-                Process saveKeyProcess = Process.Start(r);
+                Process saveKeyProcess = Process.Start(startInfo);
                 saveKeyProcess.WaitForExit();
 
                 // Any non-zero exit code counts as a failed save.

@@ -85,12 +85,11 @@ namespace MailBee.SaveKeyLib
 			if (key == null)
 				return key;
 
-			RegistryKey kd = null;
-			kd = key.OpenSubKey(subKeyName, writable);
-			if (kd == null)
-				kd = key.CreateSubKey(subKeyName);
+			RegistryKey subKey = key.OpenSubKey(subKeyName, writable);
+			if (subKey == null)
+				subKey = key.CreateSubKey(subKeyName);
 			
-			return kd;
+			return subKey;
 		}
 
 		private static string SecureLicenseKey(string key)
