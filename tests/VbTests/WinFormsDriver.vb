@@ -100,11 +100,13 @@ Public Class WinFormsDriver
         Return found
     End Function
 
-    ' Waits for a message box, closes it and returns its text.
+    ' Waits for a message box, closes it, waits for its modal loop to end and returns its text.
     Public Shared Function AnswerMessageBox() As String
         Dim box = WaitForForm(Function(f) f.GetType().FullName = "System.Windows.Forms.MessageBox+MessageBoxForm")
         Dim message = CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box))
         box.Invoke(New Action(AddressOf box.Close))
+        ' The box's modal loop may still run what the test sends next (a click re-entering the handler) until it ends.
+        WaitUntil(Function() Not box.Modal)
         Return message
     End Function
 
