@@ -1,6 +1,7 @@
 // Stand-in for the mail library that the samples call (see README.md): what the SMTP, POP3 and IMAP
 // classes share, handing on to MailKit's clients.
 using System;
+using System.Collections.Concurrent;
 using System.Linq;
 using System.Security.Cryptography.X509Certificates;
 using System.Threading;
@@ -18,6 +19,8 @@ namespace MailBee
         // The context of the thread that created the client (a form's, in the WinForms samples).
         private readonly SynchronizationContext _context = SynchronizationContext.Current;
         private Task _connecting;
+        // Raised events in order: Mono may run a context's posts out of order, so each post runs the oldest.
+        private readonly ConcurrentQueue<Action> _raised = new ConcurrentQueue<Action>();
 
         internal Service(MailService client)
         {
@@ -106,7 +109,13 @@ namespace MailBee
             }
             else
             {
-                _context.Post(state => raise(), null);
+                _raised.Enqueue(raise);
+                _context.Post(state =>
+                {
+                    Action oldest;
+                    _raised.TryDequeue(out oldest);
+                    oldest();
+                }, null);
             }
         }
 
