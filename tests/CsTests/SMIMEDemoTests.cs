@@ -30,7 +30,7 @@ namespace CsTests
             app.Get("WebFormSmtp.aspx");
             var fields = new Dictionary<string, string> {
                 ["TextBox_ServerName"] = "127.0.0.1", ["TextBox_From"] = from, ["TextBox_To"] = to,
-                ["TextBox_Subject"] = "Signed news", ["TextBox_Body"] = "Hello", ["CheckBox_Sign"] = "on",
+                ["TextBox_Subject"] = "Signed news", ["TextBox_Body"] = "Hello from smime2@example.test", ["CheckBox_Sign"] = "on",
                 ["TextBox_PrivateFilename"] = app.Certs + "/smime2.pfx", ["TextBox_PrivatePfxPassword"] = pfxPassword,
                 ["DropDownList_PublicFileType"] = "file", ["TextBox_PublicFilename"] = app.Certs + "/smime1.cer" };
             if (encrypt) fields["CheckBox_Encrypt"] = "on";
@@ -69,6 +69,7 @@ namespace CsTests
                 Assert.Contains("Signature is valid.", html);
                 Assert.Contains("From: smime2@example.test<br>To: smime1@example.test<br>Subject: Signed news<br>", html);
                 Assert.Contains("Hello", html);
+                Assert.Contains("<a href=\"mailto:smime2@example.test\">", html);
             }
             Assert.Contains("Signature is invalid because: TrustedRoot.", Read("WebFormPop3.aspx", ca: ""));
         }

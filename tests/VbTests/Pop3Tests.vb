@@ -51,12 +51,13 @@ Public Class Pop3Tests
 
     <Fact>
     Public Sub Pop3Demo1Web_ShowsNewestMessageAsHtml()
-        Fill("pop2", Raw("Older", "old"), Raw("Q&A", "See http://example.test/page", "a.txt"))
+        Fill("pop2", Raw("Older", "old"), Raw("Q&A", "See http://example.test/page or ftp://ftp.example.test/pub/file.txt", "a.txt"))
         Using web As New WebApp("005_POP3Demo1/src")
             Dim html = Download(web, "secret")
             Assert.Contains("From: &quot;Ann&quot; &lt;ann@example.test&gt;<br>", html)
             Assert.Contains("Subject: Q&amp;A<br>", html)
             Assert.Contains("See <a href=""http://example.test/page"">http://example.test/page</a>", html)
+            Assert.Contains("<a href=""ftp://ftp.example.test/pub/file.txt"">", html)
             Assert.Contains("a.txt [5 bytes]", html)
             Fill("pop2", Raw("Page", "<p>Safe <b>part</b><script>alert(1)</script></p>", type:="text/html"))
             html = Download(web, "secret")

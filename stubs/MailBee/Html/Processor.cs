@@ -35,10 +35,14 @@ namespace MailBee.Html
 
         internal HtmlSanitizer Sanitizer { get; private set; }
 
-        // Drops scripts, event attributes and other unsafe markup.
+        // Drops scripts, event attributes and other unsafe markup; keeps the ftp: and mailto: links that
+        // MessageParserConfig.PlainToHtml makes.
         public static RuleSet GetSafeHtmlRules()
         {
-            return new RuleSet(new HtmlSanitizer());
+            var sanitizer = new HtmlSanitizer();
+            sanitizer.AllowedSchemes.Add("ftp");
+            sanitizer.AllowedSchemes.Add("mailto");
+            return new RuleSet(sanitizer);
         }
     }
 }
